@@ -1,0 +1,20 @@
+Imports System.Windows.Forms
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Framework
+
+
+Public Class AggValueLayers
+    Inherits ESRI.ArcGIS.Desktop.AddIns.Button
+
+    Private pDoc As IMxDocument
+
+    Public Sub New()
+        ' The form opens when the host constructs this button, not on a click.
+        m_application = My.ArcMap.Application
+        Dim form As New frmAVL
+        form.Show()
+    End Sub
+
+    Protected Overrides Sub OnUpdate()
+    End Sub
+End Class
