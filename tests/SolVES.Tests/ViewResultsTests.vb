@@ -75,10 +75,11 @@ Public Class ViewResultsTests
                                  "Background", "Background/HILLSHADE"}, Layers(maps(0)))
                    Assert.Equal("Locator Map", maps(1).Name)
                    Assert.Equal({"Study Area", "STATES"}, Layers(maps(1)))
-                   ' formatMap reads the attribute table's rows 2..n: the value index 1..10 gives classes
-                   ' for the values 2..10, labelled 1 - Low to 9 - High.
+                   ' The value index 1..10 gives the classes 1 to 10, labelled 1 - Low to 10 - High.
                    Dim uv = CType(CType(CType(maps(0).Layer(2), ICompositeLayer).Layer(0), IRasterLayer).Renderer, IRasterUniqueValueRenderer)
-                   Assert.Equal({"1 - Low", "2", "3", "4", "5", "6", "7", "8", "9 - High"}, Enumerable.Range(1, uv.ClassCount(0) - 1).Select(Function(i) uv.Label(0, i)).ToArray())
+                   Assert.Equal({"1 - Low", "2", "3", "4", "5", "6", "7", "8", "9", "10 - High"}, Enumerable.Range(1, uv.ClassCount(0) - 1).Select(Function(i) uv.Label(0, i)).ToArray())
+                   Assert.StartsWith("unique values of Value: 1 - Low = 1 ", uv.ToString())
+                   Assert.Contains("; 10 - High = 10 ", uv.ToString())
                    Assert.Equal({"frame Value Map", "surround Alternating Scale Bar", "surround North Arrow", "picture", "frame Locator Map",
                                  "graph Aesthetic_DIST_WATER_stats", "graph Aesthetic_ELEVATION_stats", "graph Aesthetic_LANDCOVER_stats",
                                  "graph Aesthetic_SLOPE_stats", "Forest", Group, "Aesthetic", "Aesthetic"}.Concat(Fit(dir, "Aesthetic")).Concat(Note).ToArray(),
