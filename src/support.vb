@@ -20,9 +20,7 @@ Public Class support
 
     Public Function openRasLayer(ByVal rasName As String, ByVal gdb As String) As IRasterLayer
         ' gdb is a geodatabase of the home folder ("\Data\Solves.gdb", resultsGDB); the layer is named after the raster.
-        Dim props As ESRI.ArcGIS.esriSystem.IPropertySet = New ESRI.ArcGIS.esriSystem.PropertySet
-        props.SetProperty("DATABASE", withHome(gdb))
-        Dim ws As IRasterWorkspaceEx = New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory().Open(props, 0)
+        Dim ws As IRasterWorkspaceEx = openWS(gdb)
         Dim layer As IRasterLayer = New RasterLayer
         layer.CreateFromDataset(ws.OpenRasterDataset(rasName))
         Return layer
@@ -237,49 +235,30 @@ Public Class support
         ' Relates the name's kernel density to MAX_GRID (the study area's highest density over all
         ' names): scratch <name>_VI = 10 * <name>_KD / MAX_GRID, whose maximum is the name's maximum
         ' on the 10-point scale. valIndGrid10 and valIndGrid100 read that maximum.
-        Dim sb As New System.Text.StringBuilder
-        Try
-            Dim gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor = rasGP(mask)
-            Dim scratch As String = withHome(scratchGDB) & "\"
-            Dim t As New ESRI.ArcGIS.SpatialAnalystTools.Times
-            t.in_raster_or_constant1 = scratch & name & "_KD"
-            t.in_raster_or_constant2 = 10.0
-            t.out_raster = scratch & name & "_KD10"
-            rasExec(gp, t, sb)
-            Dim d As New ESRI.ArcGIS.SpatialAnalystTools.Divide
-            d.in_raster_or_constant1 = scratch & name & "_KD10"
-            d.in_raster_or_constant2 = withHome(maxGrid)
-            d.out_raster = scratch & name & "_VI"
-            rasExec(gp, d, sb)
-            sb.AppendLine("Maximum value index of " & name & ": " & rasTop(name, sb))
-            Return sb.ToString()
-        Catch ex As Exception
-            Return failText(sb.ToString(), ex)
-        End Try
+        Dim scratch As String = withHome(scratchGDB) & "\"
+        Dim mess As String = runGP(rasGP(mask),
+                                   New ESRI.ArcGIS.SpatialAnalystTools.Times With {.in_raster_or_constant1 = scratch & name & "_KD", .in_raster_or_constant2 = 10.0, .out_raster = scratch & name & "_KD10"},
+                                   New ESRI.ArcGIS.SpatialAnalystTools.Divide With {.in_raster_or_constant1 = scratch & name & "_KD10", .in_raster_or_constant2 = withHome(maxGrid), .out_raster = scratch & name & "_VI"})
+        If mess.IndexOf("Failed") > 0 Then Return mess
+        Dim sb As New System.Text.StringBuilder(mess)
+        sb.AppendLine("Maximum value index of " & name & ": " & rasTop(name, sb))
+        Return sb.ToString()
     End Function
 
     Public Function valIndGrid10(ByVal name As String, ByVal mask As String) As String
         ' The Maxent surface <name> (scratch) as the integer value index <name> of the results
         ' geodatabase, 1 to the name's maximum m from valIndGrid (see rasIndex).
         Dim sb As New System.Text.StringBuilder
-        Try
-            rasIndex(withHome(scratchGDB) & "\" & name, rasTop(name, sb), withHome(resultsGDB) & "\" & name, mask, sb)
-            Return sb.ToString()
-        Catch ex As Exception
-            Return failText(sb.ToString(), ex)
-        End Try
+        Dim top As Integer = rasTop(name, sb)
+        Return sb.ToString() & rasIndex(withHome(scratchGDB) & "\" & name, top, withHome(resultsGDB) & "\" & name, mask)
     End Function
 
     Public Function valIndGrid100(ByVal name As String, ByVal mask As String) As String
         ' The same surface as scratch <name>_100 on the 100-point scale, 1 to 10 * m, so that
         ' VALUE / 10 is on the 10-point scale and Ceiling(VALUE / 10) is the value of <name>.
         Dim sb As New System.Text.StringBuilder
-        Try
-            rasIndex(withHome(scratchGDB) & "\" & name, 10 * rasTop(name, sb), withHome(scratchGDB) & "\" & name & "_100", mask, sb)
-            Return sb.ToString()
-        Catch ex As Exception
-            Return failText(sb.ToString(), ex)
-        End Try
+        Dim top As Integer = rasTop(name, sb)
+        Return sb.ToString() & rasIndex(withHome(scratchGDB) & "\" & name, 10 * top, withHome(scratchGDB) & "\" & name & "_100", mask)
     End Function
 
     Public Function makeXYEvtLay(ByVal inCsv As String, ByVal outLayer As String) As String
@@ -300,9 +279,7 @@ Public Class support
         Dim sb As New System.Text.StringBuilder
         Try
             Dim folder As String = IO.Path.Combine(HomeDir, "Results", ProjName, name)
-            Dim props As ESRI.ArcGIS.esriSystem.IPropertySet = New ESRI.ArcGIS.esriSystem.PropertySet
-            props.SetProperty("DATABASE", IO.Path.Combine(folder, "Results.gdb"))
-            Dim ws As IFeatureWorkspace = New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory().Open(props, 0)
+            Dim ws As IFeatureWorkspace = openWS(IO.Path.Combine(folder, "Results.gdb"))
             Dim sets As IEnumDataset = CType(ws, IDataset).Subsets
             Dim ds As IDataset = sets.Next
             Do Until ds Is Nothing
@@ -358,26 +335,14 @@ Public Class support
     Public Function valIndSurf(ByVal model As String, ByVal maxVal As Integer, ByVal mask As String) As String
         ' The Maxent projection <model> (scratch) as the integer value index <model> of the results
         ' geodatabase, 1 to maxVal (see rasIndex).
-        Dim sb As New System.Text.StringBuilder
-        Try
-            If maxVal < 1 Then Throw New ArgumentException("The value index maximum must be 1 or more.")
-            rasIndex(withHome(scratchGDB) & "\" & model, maxVal, withHome(resultsGDB) & "\" & model, mask, sb)
-            Return sb.ToString()
-        Catch ex As Exception
-            Return failText(sb.ToString(), ex)
-        End Try
+        If maxVal < 1 Then Return failText("", New ArgumentException("The value index maximum must be 1 or more."))
+        Return rasIndex(withHome(scratchGDB) & "\" & model, maxVal, withHome(resultsGDB) & "\" & model, mask)
     End Function
 
     Public Function valIndSurf100(ByVal model As String, ByVal maxVal As Integer, ByVal mask As String) As String
         ' The same as scratch <model>_100, 1 to 10 * maxVal, so that VALUE / 10 matches <model>.
-        Dim sb As New System.Text.StringBuilder
-        Try
-            If maxVal < 1 Then Throw New ArgumentException("The value index maximum must be 1 or more.")
-            rasIndex(withHome(scratchGDB) & "\" & model, 10 * maxVal, withHome(scratchGDB) & "\" & model & "_100", mask, sb)
-            Return sb.ToString()
-        Catch ex As Exception
-            Return failText(sb.ToString(), ex)
-        End Try
+        If maxVal < 1 Then Return failText("", New ArgumentException("The value index maximum must be 1 or more."))
+        Return rasIndex(withHome(scratchGDB) & "\" & model, 10 * maxVal, withHome(scratchGDB) & "\" & model & "_100", mask)
     End Function
 
     Public Function totGrid(ByVal prevTotal As Object, ByVal inRas As String, ByVal outRas As String, ByVal mask As String) As String
@@ -433,15 +398,6 @@ Public Class support
         Return gp
     End Function
 
-    ''' <summary>Runs a tool and adds its messages (a failing tool's too, before its exception goes on).</summary>
-    Private Function rasExec(ByVal gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor, ByVal tool As ESRI.ArcGIS.Geoprocessing.IGPProcess, ByVal sb As System.Text.StringBuilder) As ESRI.ArcGIS.Geoprocessing.IGeoProcessorResult
-        Try
-            Return gp.Execute(tool, Nothing)
-        Finally
-            sb.Append(gp.GetMessages(Nothing))
-        End Try
-    End Function
-
     ''' <summary>
     ''' The name's maximum on the 10-point scale: the highest value of scratch <name>_VI (from
     ''' valIndGrid) rounded up, within 1..10; 10 (with a note) when there is no such grid.
@@ -466,39 +422,21 @@ Public Class support
     ''' <out>_sa, _sc, _ru, _mx): Extract by Mask, Get Raster Properties (MAXIMUM), Times, RoundUp,
     ''' Cell Statistics (MAXIMUM with 1), Int.
     ''' </summary>
-    Private Sub rasIndex(ByVal src As String, ByVal top As Integer, ByVal out As String, ByVal mask As String, ByVal sb As System.Text.StringBuilder)
+    Private Function rasIndex(ByVal src As String, ByVal top As Integer, ByVal out As String, ByVal mask As String) As String
         Dim gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor = rasGP(mask)
         Dim stem As String = withHome(scratchGDB) & "\" & out.Substring(out.Replace("/", "\").LastIndexOf("\") + 1)
-        Dim em As New ESRI.ArcGIS.SpatialAnalystTools.ExtractByMask
-        em.in_raster = src
-        em.in_mask_data = rasMask(mask)
-        em.out_raster = stem & "_sa"
-        rasExec(gp, em, sb)
-        Dim gr As New ESRI.ArcGIS.DataManagementTools.GetRasterProperties
-        gr.in_raster = stem & "_sa"
-        gr.property_type = "MAXIMUM"
-        Dim pmax As Double = Double.Parse(CStr(rasExec(gp, gr, sb).ReturnValue), Globalization.CultureInfo.InvariantCulture)
-        Dim tm As New ESRI.ArcGIS.SpatialAnalystTools.Times
-        tm.in_raster_or_constant1 = stem & "_sa"
+        Dim mess As String = runGP(gp, New ESRI.ArcGIS.SpatialAnalystTools.ExtractByMask With {.in_raster = src, .in_mask_data = rasMask(mask), .out_raster = stem & "_sa"},
+                                   New ESRI.ArcGIS.DataManagementTools.GetRasterProperties With {.in_raster = stem & "_sa", .property_type = "MAXIMUM"})
+        If mess.IndexOf("Failed") > 0 Then Return mess
+        Dim pmax As Double = Double.Parse(CStr(lastResult), Globalization.CultureInfo.InvariantCulture)
         ' 1 - 1e-9 keeps the highest cells from rounding up past top.
-        tm.in_raster_or_constant2 = If(pmax > 0, top * (1 - 0.000000001) / pmax, 0.0)
-        tm.out_raster = stem & "_sc"
-        rasExec(gp, tm, sb)
-        Dim ru As New ESRI.ArcGIS.SpatialAnalystTools.RoundUp
-        ru.in_raster_or_constant = stem & "_sc"
-        ru.out_raster = stem & "_ru"
-        rasExec(gp, ru, sb)
-        Dim cs As New ESRI.ArcGIS.SpatialAnalystTools.CellStatistics
-        cs.in_rasters_or_constants = stem & "_ru; 1"
-        cs.statistics_type = "MAXIMUM"
-        cs.out_raster = stem & "_mx"
-        rasExec(gp, cs, sb)
-        Dim it As New ESRI.ArcGIS.SpatialAnalystTools.Int
-        it.in_raster_or_constant = stem & "_mx"
-        it.out_raster = out
-        rasExec(gp, it, sb)
-        sb.AppendLine("Value index 1 to " & top & " written to " & out)
-    End Sub
+        mess &= runGP(gp, New ESRI.ArcGIS.SpatialAnalystTools.Times With {.in_raster_or_constant1 = stem & "_sa", .in_raster_or_constant2 = If(pmax > 0, top * (1 - 0.000000001) / pmax, 0.0), .out_raster = stem & "_sc"},
+                      New ESRI.ArcGIS.SpatialAnalystTools.RoundUp With {.in_raster_or_constant = stem & "_sc", .out_raster = stem & "_ru"},
+                      New ESRI.ArcGIS.SpatialAnalystTools.CellStatistics With {.in_rasters_or_constants = stem & "_ru; 1", .statistics_type = "MAXIMUM", .out_raster = stem & "_mx"},
+                      New ESRI.ArcGIS.SpatialAnalystTools.Int With {.in_raster_or_constant = stem & "_mx", .out_raster = out})
+        If mess.IndexOf("Failed") > 0 Then Return mess
+        Return mess & "Value index 1 to " & top & " written to " & out
+    End Function
 
     ''' <summary>"continuous" or "categorical" for a stats table "<name>_<layer>" after strType ("layer:Continuous"), the longest matching layer; Nothing when none matches.</summary>
     Private Function rasLayerType(ByVal tableStem As String) As String
