@@ -35,9 +35,7 @@ Namespace ESRI.ArcGIS.DataManagementTools
                     g.Values(row, col) = If(method = "NEAREST", RasterKit.Sample(src, x, y), RasterKit.Bilinear(src, x, y))
                 Next
             Next
-            RasterKit.ApplyMask(gp, g)
-            g.Save(RasterKit.PathOf(out_raster))
-            Return RasterKit.PathOf(out_raster)
+            Return RasterKit.Save(gp, g, out_raster)
         End Function
     End Class
 
@@ -135,10 +133,8 @@ Namespace ESRI.ArcGIS.ConversionTools
                     g.Values(row, col) = RasterKit.Sample(src, RasterKit.CX(g, col), RasterKit.CY(g, row))
                 Next
             Next
-            RasterKit.ApplyMask(gp, g)
             g.SpatialReference = Nothing
-            g.Save(RasterKit.PathOf(out_ascii_file))
-            Return RasterKit.PathOf(out_ascii_file)
+            Return RasterKit.Save(gp, g, out_ascii_file)
         End Function
     End Class
 

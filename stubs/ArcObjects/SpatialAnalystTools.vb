@@ -172,8 +172,15 @@ Namespace ESRI.ArcGIS.Stub
             Return If(wsum > 0, sum / wsum, Double.NaN)
         End Function
 
+        ''' <summary>Writes a tool's output grid, NoData outside the Mask environment, and returns its path.</summary>
+        Friend Shared Function Save(ByVal gp As GP.Geoprocessor, ByVal g As AsciiGrid, ByVal out As Object) As String
+            ApplyMask(gp, g)
+            g.Save(PathOf(out))
+            Return PathOf(out)
+        End Function
+
         ''' <summary>Sets NoData where a cell's centre lies outside the Mask environment.</summary>
-        Friend Shared Sub ApplyMask(ByVal gp As GP.Geoprocessor, ByVal g As AsciiGrid)
+        Private Shared Sub ApplyMask(ByVal gp As GP.Geoprocessor, ByVal g As AsciiGrid)
             Dim m As ZoneSource = EnvMask(gp)
             If m Is Nothing Then Return
             For r As Integer = 0 To g.NRows - 1
@@ -344,9 +351,7 @@ Namespace ESRI.ArcGIS.SpatialAnalystTools
                     g.Values(row, col) = If(any, sum / r2 * factor, Double.NaN)
                 Next
             Next
-            RasterKit.ApplyMask(gp, g)
-            g.Save(RasterKit.PathOf(out_raster))
-            Return RasterKit.PathOf(out_raster)
+            Return RasterKit.Save(gp, g, out_raster)
         End Function
 
         ''' <summary>Square metres per area unit (the map unit is the metre).</summary>
@@ -422,9 +427,7 @@ Namespace ESRI.ArcGIS.SpatialAnalystTools
                     End If
                 Next
             Next
-            RasterKit.ApplyMask(gp, g)
-            g.Save(RasterKit.PathOf(out_raster))
-            Return RasterKit.PathOf(out_raster)
+            Return RasterKit.Save(gp, g, out_raster)
         End Function
     End Class
 
@@ -578,9 +581,7 @@ Namespace ESRI.ArcGIS.SpatialAnalystTools
                     g.Values(row, col) = If(mask.At(x, y) Is Nothing, Double.NaN, RasterKit.Sample(src, x, y))
                 Next
             Next
-            RasterKit.ApplyMask(gp, g)
-            g.Save(RasterKit.PathOf(out_raster))
-            Return RasterKit.PathOf(out_raster)
+            Return RasterKit.Save(gp, g, out_raster)
         End Function
     End Class
 
@@ -620,9 +621,7 @@ Namespace ESRI.ArcGIS.SpatialAnalystTools
                     g.Values(row, col) = If(Double.IsNaN(v(0)) OrElse Double.IsNaN(v(1)), Double.NaN, Apply(v(0), v(1), g.IsInteger))
                 Next
             Next
-            RasterKit.ApplyMask(gp, g)
-            g.Save(RasterKit.PathOf(out_raster))
-            Return RasterKit.PathOf(out_raster)
+            Return RasterKit.Save(gp, g, out_raster)
         End Function
     End Class
 
@@ -673,9 +672,7 @@ Namespace ESRI.ArcGIS.SpatialAnalystTools
                     g.Values(row, col) = If(Double.IsNaN(v), Double.NaN, Apply(v))
                 Next
             Next
-            RasterKit.ApplyMask(gp, g)
-            g.Save(RasterKit.PathOf(out_raster))
-            Return RasterKit.PathOf(out_raster)
+            Return RasterKit.Save(gp, g, out_raster)
         End Function
     End Class
 
