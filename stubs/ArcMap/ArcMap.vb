@@ -32,6 +32,23 @@ Public Class Host
 
     Private ReadOnly m_instances As New Dictionary(Of String, Button)(StringComparer.OrdinalIgnoreCase)
 
+    Shared Sub New()
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf FromAddInFolder
+    End Sub
+
+    ''' <summary>
+    ''' An assembly that an add-in asks for and the program does not have (for example the version
+    ''' that its form resources name), from the add-in's own folder whatever its version, as ArcMap
+    ''' loads an add-in's dependencies from where the add-in is.
+    ''' </summary>
+    Private Shared Function FromAddInFolder(ByVal sender As Object, ByVal e As ResolveEventArgs) As Assembly
+        For Each addIn As Assembly In s_started.Keys.ToArray()
+            Dim file As String = Path.Combine(Path.GetDirectoryName(New Uri(addIn.CodeBase).LocalPath), New AssemblyName(e.Name).Name & ".dll")
+            If IO.File.Exists(file) Then Return Assembly.LoadFrom(file)
+        Next
+        Return Nothing
+    End Function
+
     Public ReadOnly Property Application As MxApplication
     Public ReadOnly Property AddInAssembly As Assembly
     Public ReadOnly Property AddInNamespace As String
