@@ -912,6 +912,7 @@ Public Class formatMap
     ''' are shown and not rethrown.
     ''' </summary>
     Public Sub ChangeRenderToUVRenderer(ByVal pRLayer As IRasterLayer)
+        ' this code now works for case where value = 0 is in the set (e.g. Broadleaf, Coniferous tree cover layers)
         Try
             Dim pRaster As IRaster = pRLayer.Raster
             Dim pRasterBandCollection As IRasterBandCollection = pRaster
@@ -930,7 +931,7 @@ Public Class formatMap
             Dim vIndex As Integer = pTable.FindField(pField)
             ' The ramp fills indices 0 to 10, and the loop below starts at class 1. Index 0 is
             ' only a transparent entry, so the ramp has colours for attribute tables of up to
-            ' 10 rows.
+            ' 11 rows.
             Dim pRColor(11) As IColor
             pRColor(0) = New RgbColor
             pRColor(0).Transparency = CByte(0)
@@ -958,24 +959,25 @@ Public Class formatMap
             Dim pRasterRen As IRasterRenderer = pUVRen
             pRasterRen.Raster = pRaster
             pRasterRen.Update()
-            ' The loop below fills class indices 1 to RowCount; class 0 receives no value
+            ' The loop below fills class indices 1 to RowCount - 1; class 0 receives no value
             ' there.
-            pUVRen.ClassCount(0) = pNumRows + 1
+            pUVRen.ClassCount(0) = pNumRows
             pUVRen.Field = pField
             Dim value As Object
             Dim i As Long
             Dim row As IRow
             Dim pFillSym As ISimpleFillSymbol
-            ' Rows are fetched by object ID 1 through RowCount, so object IDs must run
-            ' contiguously from 1. With 10 rows, classes 1 to 10 are labelled "1 - Low" through
-            ' "10 - High" and coloured from pRColor(1) blue to pRColor(10) red.
-            For i = 2 To pNumRows + 1
-                row = pTable.GetRow(i - 1)
+            ' Rows are fetched by object ID 2 through RowCount, so object IDs must run
+            ' contiguously from 1, and the first row is left out of the classes. With 11 rows,
+            ' classes 1 to 10 are labelled "1 - Low" through "10 - High" and coloured from
+            ' pRColor(1) blue to pRColor(10) red.
+            For i = 2 To pNumRows
+                row = pTable.GetRow(i)
                 value = row.Value(vIndex)
                 pUVRen.AddValue(0, CInt(i - 1), value)
                 pUVRen.Label(0, CInt(i - 1)) = CStr(i - 1)
                 If i = 2 Then pUVRen.Label(0, CInt(i - 1)) = pUVRen.Label(0, CInt(i - 1)) + " - Low"
-                If i = pNumRows + 1 Then pUVRen.Label(0, CInt(i - 1)) = pUVRen.Label(0, CInt(i - 1)) + " - High"
+                If i = pNumRows Then pUVRen.Label(0, CInt(i - 1)) = pUVRen.Label(0, CInt(i - 1)) + " - High"
                 pFillSym = New SimpleFillSymbol
                 pFillSym.Color = pRColor(i - 1)
                 pUVRen.Symbol(0, CInt(i - 1)) = pFillSym
@@ -1378,7 +1380,7 @@ Public Class formatMap
                                     ' graphName and dbName are still Nothing here. OpenGraph
                                     ' replaces the label and value fields itself for the
                                     ' "continuous" and "categorical" suffixes.
-                                    OpenGraph(valField.ToLower, pSubDataset.Name, graphName, dbName, gxmin, gymin, gxmax, gymax, name)
+                                    OpenGraph(valField.ToLower, tn, graphName, dbName, gxmin, gymin, gxmax, gymax, name)
                                 Else
                                     MsgBox("More graphs were created than can be added to the map document.  Only the first 6 graphs will be added to the map.  All graphs are saved as images in the Results directory.")
                                     Exit Sub

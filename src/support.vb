@@ -10,7 +10,6 @@ Imports ESRI.ArcGIS.DataManagementTools
 Imports ESRI.ArcGIS.AnalysisTools
 Imports ESRI.ArcGIS.ConversionTools
 Imports ESRI.ArcGIS.SpatialStatisticsTools
-Imports ESRI.ArcGIS.Stub
 
 ''' <summary>
 ''' Processing steps of the add-in. Each member that runs a tool returns the tool's messages; on a
@@ -214,18 +213,20 @@ Public Class support
         Dim mess As String = runGP(New AverageNearestNeighbor With {.Input_Feature_Class = withHome(inPts), .Distance_Method = distMethod.ToUpper.Replace(" ", "_"), .Generate_Report = If(report = "true", "GENERATE_REPORT", "NO_REPORT"), .Area = area})
         If mess.IndexOf("Failed") > 0 Then Return mess
         Try
-            Dim ann As Double() = lastResult
+            ' The tool's derived outputs 0 and 1 are the nearest neighbour ratio and the z-score.
+            Dim inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+            Dim ratio As Double = Double.Parse(lastResult.GetOutput(0).GetAsText(), inv)
+            Dim zScore As Double = Double.Parse(lastResult.GetOutput(1).GetAsText(), inv)
             Dim cut As Integer = Math.Max(inPts.LastIndexOf("\"), inPts.LastIndexOf("/"))
             Dim row As IRow = openTable(inPts.Substring(cut + 1), inPts.Substring(0, cut)).Search(Nothing, False).NextRow
-            Dim t As GdbTable = GdbTable.Load(withHome(resultsGDB & "\AVG_NN"))
-            Dim vals(t.Fields.Count - 1) As Object
-            vals(t.FindField("NAME")) = row.Value(row.Fields.FindField(nameFld))
-            vals(t.FindField("N_COUNT")) = pntCount
-            vals(t.FindField("R_RATIO")) = ann(0)
-            vals(t.FindField("Z_SCORE")) = ann(1)
-            t.AddRow(vals)
-            t.Save(withHome(resultsGDB & "\AVG_NN"))
-            Return mess & "Added " & CStr(vals(t.FindField("NAME"))) & " to AVG_NN"
+            Dim tbl As ITable = openTable("AVG_NN", resultsGDB)
+            Dim newRow As IRow = tbl.CreateRow
+            newRow.Value(tbl.FindField("NAME")) = row.Value(row.Fields.FindField(nameFld))
+            newRow.Value(tbl.FindField("N_COUNT")) = pntCount
+            newRow.Value(tbl.FindField("R_RATIO")) = ratio
+            newRow.Value(tbl.FindField("Z_SCORE")) = zScore
+            newRow.Store()
+            Return mess & "Added " & CStr(newRow.Value(tbl.FindField("NAME"))) & " to AVG_NN"
         Catch ex As Exception
             Return failText(mess, ex)
         End Try
@@ -240,40 +241,44 @@ Public Class support
                                    New ESRI.ArcGIS.SpatialAnalystTools.Times With {.in_raster_or_constant1 = scratch & name & "_KD", .in_raster_or_constant2 = 10.0, .out_raster = scratch & name & "_KD10"},
                                    New ESRI.ArcGIS.SpatialAnalystTools.Divide With {.in_raster_or_constant1 = scratch & name & "_KD10", .in_raster_or_constant2 = withHome(maxGrid), .out_raster = scratch & name & "_VI"})
         If mess.IndexOf("Failed") > 0 Then Return mess
-        Dim sb As New System.Text.StringBuilder(mess)
-        sb.AppendLine("Maximum value index of " & name & ": " & rasTop(name, sb))
-        Return sb.ToString()
+        Dim top As Integer
+        mess &= rasTop(name, top)
+        If mess.IndexOf("Failed") > 0 Then Return mess
+        Return mess & "Maximum value index of " & name & ": " & top & vbCrLf
     End Function
 
     Public Function valIndGrid10(ByVal name As String, ByVal mask As String) As String
         ' The Maxent surface <name> (scratch) as the integer value index <name> of the results
-        ' geodatabase, 1 to the name's maximum m from valIndGrid (see rasIndex).
-        Dim sb As New System.Text.StringBuilder
-        Dim top As Integer = rasTop(name, sb)
-        Return sb.ToString() & rasIndex(withHome(scratchGDB) & "\" & name, top, withHome(resultsGDB) & "\" & name, mask)
+        ' geodatabase, 0 to the name's maximum m from valIndGrid (see rasIndex).
+        Dim top As Integer
+        Dim mess As String = rasTop(name, top)
+        If mess.IndexOf("Failed") > 0 Then Return mess
+        Return mess & rasIndex(withHome(scratchGDB) & "\" & name, top, withHome(resultsGDB) & "\" & name, mask)
     End Function
 
     Public Function valIndGrid100(ByVal name As String, ByVal mask As String) As String
-        ' The same surface as scratch <name>_100 on the 100-point scale, 1 to 10 * m, so that
-        ' VALUE / 10 is on the 10-point scale and Ceiling(VALUE / 10) is the value of <name>.
-        Dim sb As New System.Text.StringBuilder
-        Dim top As Integer = rasTop(name, sb)
-        Return sb.ToString() & rasIndex(withHome(scratchGDB) & "\" & name, 10 * top, withHome(scratchGDB) & "\" & name & "_100", mask)
+        ' The same surface as scratch <name>_100 on the 100-point scale, 0 to 10 * m, so that
+        ' VALUE / 10 is on the 10-point scale and Int(VALUE / 10) is the value of <name>.
+        Dim top As Integer
+        Dim mess As String = rasTop(name, top)
+        If mess.IndexOf("Failed") > 0 Then Return mess
+        Return mess & rasIndex(withHome(scratchGDB) & "\" & name, 10 * top, withHome(scratchGDB) & "\" & name & "_100", mask)
     End Function
 
     Public Function makeXYEvtLay(ByVal inCsv As String, ByVal outLayer As String) As String
         ' The points take the study area's spatial reference (Maxent's output is on its grid).
-        Dim sr As ISpatialReference = Nothing
+        Dim sr As ISpatialReference
         Try
             sr = CType(openLayer("Study_Area_Final", resultsGDB), IGeoDataset).SpatialReference
         Catch ex As Exception
+            Return failText("", ex)
         End Try
         Return runGP(New MakeXYEventLayer With {.table = withHome(inCsv), .in_x_field = "X", .in_y_field = "Y", .out_layer = withHome(outLayer), .spatial_reference = sr})
     End Function
 
     Public Function createGraphs(ByVal name As String) As String
         ' One PNG per *_stats table of the results geodatabase of Results\<project>\<name>, into that
-        ' folder: <table without _stats>_<continuous|categorical>.png after the layer's type in
+        ' folder: <table>_<continuous|categorical>.png after the layer's type in
         ' strType ("layer:Continuous"), drawn as formatMap.OpenGraph sets graphs up (VI against MEAN
         ' or MAJORITY, rows with VI > 0). Tables of no listed layer get no graph.
         Dim sb As New System.Text.StringBuilder
@@ -314,7 +319,7 @@ Public Class support
                         yAxis.Title = If(continuous, "MEAN", "MAJORITY")
                         yAxis.ValueFormat = "0"
                         graph.Reload()
-                        Dim png As String = IO.Path.Combine(folder, tn & "_" & kind & ".png")
+                        Dim png As String = IO.Path.Combine(folder, ds.Name & "_" & kind & ".png")
                         graph.ExportToFile(png)
                         sb.AppendLine("Graph written: " & png)
                     End If
@@ -334,13 +339,13 @@ Public Class support
 
     Public Function valIndSurf(ByVal model As String, ByVal maxVal As Integer, ByVal mask As String) As String
         ' The Maxent projection <model> (scratch) as the integer value index <model> of the results
-        ' geodatabase, 1 to maxVal (see rasIndex).
+        ' geodatabase, 0 to maxVal (see rasIndex).
         If maxVal < 1 Then Return failText("", New ArgumentException("The value index maximum must be 1 or more."))
         Return rasIndex(withHome(scratchGDB) & "\" & model, maxVal, withHome(resultsGDB) & "\" & model, mask)
     End Function
 
     Public Function valIndSurf100(ByVal model As String, ByVal maxVal As Integer, ByVal mask As String) As String
-        ' The same as scratch <model>_100, 1 to 10 * maxVal, so that VALUE / 10 matches <model>.
+        ' The same as scratch <model>_100, 0 to 10 * maxVal, so that VALUE / 10 matches <model>.
         If maxVal < 1 Then Return failText("", New ArgumentException("The value index maximum must be 1 or more."))
         Return rasIndex(withHome(scratchGDB) & "\" & model, 10 * maxVal, withHome(scratchGDB) & "\" & model & "_100", mask)
     End Function
@@ -400,27 +405,21 @@ Public Class support
 
     ''' <summary>
     ''' The name's maximum on the 10-point scale: the highest value of scratch <name>_VI (from
-    ''' valIndGrid) rounded up, within 1..10; 10 (with a note) when there is no such grid.
+    ''' valIndGrid) rounded up, within 1..10. Returns the tool's messages, with "Failed" when there
+    ''' is no such grid.
     ''' </summary>
-    Private Function rasTop(ByVal name As String, ByVal sb As System.Text.StringBuilder) As Integer
-        Try
-            Dim gr As New ESRI.ArcGIS.DataManagementTools.GetRasterProperties
-            gr.in_raster = withHome(scratchGDB) & "\" & name & "_VI"
-            gr.property_type = "MAXIMUM"
-            Dim top As Double = Double.Parse(CStr(rasGP(Nothing).Execute(gr, Nothing).ReturnValue), Globalization.CultureInfo.InvariantCulture)
-            Return CInt(Math.Max(1, Math.Min(10, Math.Ceiling(top - 0.000001))))
-        Catch ex As Exception
-            sb.AppendLine("No value index grid " & name & "_VI in the scratch geodatabase: the maximum value index is taken as 10.")
-            Return 10
-        End Try
+    Private Function rasTop(ByVal name As String, ByRef top As Integer) As String
+        Dim mess As String = runGP(rasGP(Nothing), New ESRI.ArcGIS.DataManagementTools.GetRasterProperties With {.in_raster = withHome(scratchGDB) & "\" & name & "_VI", .property_type = "MAXIMUM"})
+        If mess.IndexOf("Failed") > 0 Then Return mess
+        top = CInt(Math.Max(1, Math.Min(10, Math.Ceiling(Double.Parse(CStr(lastResult.ReturnValue), Globalization.CultureInfo.InvariantCulture) - 0.000001))))
+        Return mess
     End Function
 
     ''' <summary>
-    ''' The value index rule: out = Max(1, Ceiling(top * p / pmax)), p the surface's value and pmax
-    ''' its highest value within the study area: integers 1..top, proportional to the surface, the
-    ''' highest cells at top, NoData outside the study area. Steps (their rasters stay in scratch as
-    ''' <out>_sa, _sc, _ru, _mx): Extract by Mask, Get Raster Properties (MAXIMUM), Times, RoundUp,
-    ''' Cell Statistics (MAXIMUM with 1), Int.
+    ''' The value index rule: out = Int(top * p / pmax), p the surface's value and pmax its highest
+    ''' value within the study area: integers 0..top, proportional to the surface, the highest
+    ''' cells at top, NoData outside the study area. Steps (their rasters stay in scratch as
+    ''' <out>_sa, _sc): Extract by Mask, Get Raster Properties (MAXIMUM), Times, Int.
     ''' </summary>
     Private Function rasIndex(ByVal src As String, ByVal top As Integer, ByVal out As String, ByVal mask As String) As String
         Dim gp As ESRI.ArcGIS.Geoprocessor.Geoprocessor = rasGP(mask)
@@ -428,14 +427,12 @@ Public Class support
         Dim mess As String = runGP(gp, New ESRI.ArcGIS.SpatialAnalystTools.ExtractByMask With {.in_raster = src, .in_mask_data = rasMask(mask), .out_raster = stem & "_sa"},
                                    New ESRI.ArcGIS.DataManagementTools.GetRasterProperties With {.in_raster = stem & "_sa", .property_type = "MAXIMUM"})
         If mess.IndexOf("Failed") > 0 Then Return mess
-        Dim pmax As Double = Double.Parse(CStr(lastResult), Globalization.CultureInfo.InvariantCulture)
-        ' 1 - 1e-9 keeps the highest cells from rounding up past top.
-        mess &= runGP(gp, New ESRI.ArcGIS.SpatialAnalystTools.Times With {.in_raster_or_constant1 = stem & "_sa", .in_raster_or_constant2 = If(pmax > 0, top * (1 - 0.000000001) / pmax, 0.0), .out_raster = stem & "_sc"},
-                      New ESRI.ArcGIS.SpatialAnalystTools.RoundUp With {.in_raster_or_constant = stem & "_sc", .out_raster = stem & "_ru"},
-                      New ESRI.ArcGIS.SpatialAnalystTools.CellStatistics With {.in_rasters_or_constants = stem & "_ru; 1", .statistics_type = "MAXIMUM", .out_raster = stem & "_mx"},
-                      New ESRI.ArcGIS.SpatialAnalystTools.Int With {.in_raster_or_constant = stem & "_mx", .out_raster = out})
+        Dim pmax As Double = Double.Parse(CStr(lastResult.ReturnValue), Globalization.CultureInfo.InvariantCulture)
+        ' top + 1e-9 keeps the highest cells from truncating below top.
+        mess &= runGP(gp, New ESRI.ArcGIS.SpatialAnalystTools.Times With {.in_raster_or_constant1 = stem & "_sa", .in_raster_or_constant2 = If(pmax > 0, (top + 0.000000001) / pmax, 0.0), .out_raster = stem & "_sc"},
+                      New ESRI.ArcGIS.SpatialAnalystTools.Int With {.in_raster_or_constant = stem & "_sc", .out_raster = out})
         If mess.IndexOf("Failed") > 0 Then Return mess
-        Return mess & "Value index 1 to " & top & " written to " & out
+        Return mess & "Value index 0 to " & top & " written to " & out
     End Function
 
     ''' <summary>"continuous" or "categorical" for a stats table "<name>_<layer>" after strType ("layer:Continuous"), the longest matching layer; Nothing when none matches.</summary>
@@ -455,8 +452,8 @@ Public Class support
 
     ' ---- Helpers of all members ----
 
-    ''' <summary>The return value of the last tool that runGP ran.</summary>
-    Private lastResult As Object
+    ''' <summary>The result of the last tool that runGP ran.</summary>
+    Private lastResult As IGeoProcessorResult
 
     ''' <summary>A path of the forms completed with HomeDir, unless it already starts with it.</summary>
     Private Function withHome(ByVal p As String) As String
@@ -482,7 +479,7 @@ Public Class support
         Dim mess As String = ""
         Try
             For Each tool As IGPProcess In tools
-                lastResult = gp.Execute(tool, Nothing).ReturnValue
+                lastResult = gp.Execute(tool, Nothing)
                 mess &= gp.GetMessages(0)
             Next
             Return mess

@@ -72,8 +72,9 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface IRow
-        ReadOnly Property Value(ByVal Index As Integer) As Object
+        Property Value(ByVal Index As Integer) As Object
         ReadOnly Property Fields As IFields
+        Sub Store()
     End Interface
 
     Public Interface IFeature
@@ -96,6 +97,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function Search(ByVal QueryFilter As IQueryFilter, ByVal Recycling As Boolean) As ICursor
         Function RowCount(ByVal QueryFilter As IQueryFilter) As Integer
         Function GetRow(ByVal OID As Integer) As IRow
+        Function CreateRow() As IRow
     End Interface
 
     Public Interface IFeatureClass
@@ -103,6 +105,11 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property Fields As IFields
         Function FindField(ByVal Name As String) As Integer
         Function Search(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor
+    End Interface
+
+    ''' <summary>A geoprocessing value, such as a tool's derived output.</summary>
+    Public Interface IGPValue
+        Function GetAsText() As String
     End Interface
 
     Public Interface ITableDefinition
@@ -283,11 +290,22 @@ Namespace ESRI.ArcGIS.Geodatabase
             End If
         End Sub
 
-        Public ReadOnly Property Value(ByVal Index As Integer) As Object Implements IRow.Value
+        ''' <summary>The stored table of a row made by CreateRow, which Store adds the row to.</summary>
+        Friend Owner As Table
+
+        Public Property Value(ByVal Index As Integer) As Object Implements IRow.Value
             Get
                 Return values(Index)
             End Get
+            Set(ByVal v As Object)
+                values(Index) = v
+            End Set
         End Property
+
+        Public Sub Store() Implements IRow.Store
+            If Owner Is Nothing Then Throw New NotSupportedException("Only a row made by CreateRow is stored.")
+            Owner.Insert(values)
+        End Sub
 
         Public ReadOnly Property Fields As IFields Implements IRow.Fields
             Get
@@ -441,6 +459,19 @@ Namespace ESRI.ArcGIS.Geodatabase
             Next
             Throw New ArgumentException("No row with OBJECTID " & OID)
         End Function
+
+        ''' <summary>A new row of empty values, added to the table by its Store.</summary>
+        Public Function CreateRow() As IRow Implements ITable.CreateRow
+            Dim values(Data.Fields.Count - 1) As Object
+            Return New Row(values, Fields, -1) With {.Owner = Me}
+        End Function
+
+        ''' <summary>Adds the values as a row with the next OBJECTID and saves the table's file.</summary>
+        Friend Sub Insert(ByVal values As Object())
+            Dim d As GdbTable = Data
+            d.AddRow(values)
+            d.Save(file)
+        End Sub
 
         Public ReadOnly Property Name As String Implements IDataset.Name
             Get

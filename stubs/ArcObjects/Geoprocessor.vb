@@ -12,6 +12,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
 
     Public Interface IGeoProcessorResult
         ReadOnly Property ReturnValue() As Object
+        Function GetOutput(ByVal index As Integer) As ESRI.ArcGIS.Geodatabase.IGPValue
     End Interface
 
 End Namespace
@@ -142,17 +143,26 @@ Namespace ESRI.ArcGIS.Geoprocessor
             Return r
         End Function
 
+        ''' <summary>A tool's result: a tool with several derived outputs returns them as an Object(), the first being the return value.</summary>
         Private Class GPResult
-            Implements ESRI.ArcGIS.Geoprocessing.IGeoProcessorResult
+            Implements ESRI.ArcGIS.Geoprocessing.IGeoProcessorResult, ESRI.ArcGIS.Geodatabase.IGPValue
             Private ReadOnly value As Object
             Public Sub New(ByVal value As Object)
                 Me.value = value
             End Sub
             Public ReadOnly Property ReturnValue() As Object Implements ESRI.ArcGIS.Geoprocessing.IGeoProcessorResult.ReturnValue
                 Get
-                    Return value
+                    Return If(TypeOf value Is Object(), CType(value, Object())(0), value)
                 End Get
             End Property
+            Public Function GetOutput(ByVal index As Integer) As ESRI.ArcGIS.Geodatabase.IGPValue Implements ESRI.ArcGIS.Geoprocessing.IGeoProcessorResult.GetOutput
+                If TypeOf value Is Object() Then Return New GPResult(CType(value, Object())(index))
+                If index <> 0 Then Throw New ArgumentOutOfRangeException(NameOf(index))
+                Return Me
+            End Function
+            Public Function GetAsText() As String Implements ESRI.ArcGIS.Geodatabase.IGPValue.GetAsText
+                Return If(TypeOf value Is Double, CDbl(value).ToString("R", Globalization.CultureInfo.InvariantCulture), Convert.ToString(value, Globalization.CultureInfo.InvariantCulture))
+            End Function
         End Class
     End Class
 

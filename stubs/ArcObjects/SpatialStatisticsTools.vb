@@ -10,7 +10,8 @@ Namespace ESRI.ArcGIS.SpatialStatisticsTools
     ''' Average Nearest Neighbor of the features (their points, or centroids): observed mean distance
     ''' to the nearest other feature Do, expected De = 0.5 / sqrt(n / A), ratio Do / De and
     ''' z = (Do - De) / (0.26136 / sqrt(n * n / A)). A is Area (the data's units squared), or the
-    ''' features' envelope when not given. The return value is {ratio, z, De, Do}.
+    ''' features' envelope when not given. Its derived outputs begin, as the tool's do, with the
+    ''' ratio (NNRatio) and the z-score (NNZScore).
     ''' </summary>
     Public Class AverageNearestNeighbor
         Inherits GPTool
@@ -61,7 +62,7 @@ Namespace ESRI.ArcGIS.SpatialStatisticsTools
             gp.AddMessage("Expected Mean Distance: " & expected.ToString("R", inv))
             gp.AddMessage("Nearest Neighbor Ratio: " & ratio.ToString("R", inv))
             gp.AddMessage("z-score: " & z.ToString("R", inv))
-            Return New Double() {ratio, z, expected, observed}
+            Return New Object() {ratio, z}
         End Function
     End Class
 

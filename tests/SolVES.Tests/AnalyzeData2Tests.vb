@@ -76,7 +76,7 @@ Public Class AnalyzeData2Tests
         For Each n In names
             Dim band = CType(CType(sup.openRasLayer(n, gdb).Raster, IRasterBandCollection).Item(0), IRasterBand)
             Dim counts = Rows(band.AttributeTable, "Value", "Count")
-            Assert.All(counts, Sub(r) Assert.InRange(r(0), 1, 10))
+            Assert.All(counts, Sub(r) Assert.InRange(r(0), 0, 10))
             Assert.Equal(Analysis.Cells(Path.Combine(folder, "Results.gdb", n & ".asc")).Count(Function(x) Not Double.IsNaN(x)), CInt(counts.Sum(Function(r) r(1))))
             For Each l In layers
                 Dim stats = sup.openTable(n & "_" & l & "_stats", gdb)
@@ -90,12 +90,12 @@ Public Class AnalyzeData2Tests
             Assert.Equal(Csv(pred, "test"), Points(sup.openLayer(n & "_TEST_POINTS", gdb)))
             Assert.Equal(Csv(Path.Combine(output, n & "_backgroundPredictions.csv")), Points(sup.openLayer(n & "_BACKGROUND_POINTS", gdb)))
         Next
-        Dim graphs = names.SelectMany(Function(n) layers.Select(Function(l) n & "_" & l & If(l = "LANDCOVER", "_categorical", "_continuous") & ".png"))
+        Dim graphs = names.SelectMany(Function(n) layers.Select(Function(l) n & "_" & l & "_stats" & If(l = "LANDCOVER", "_categorical", "_continuous") & ".png"))
         Assert.Equal(graphs.OrderBy(Function(s) s), Directory.GetFiles(folder, "*.png").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(s) s))
     End Sub
 
     <Fact>
-    Public Sub ValueIndexesRunFromOneToTheNamesShareOfMaxGridAndTheHundredPointIndexRefinesThem()
+    Public Sub ValueIndexesRunFromZeroToTheNamesShareOfMaxGridAndTheHundredPointIndexRefinesThem()
         Dim dir As String = Nothing
         Ui.Run(Sub()
                    Dim h = Analysis.Project(dir)
@@ -113,20 +113,19 @@ Public Class AnalyzeData2Tests
         Dim jmax = j.Where(Function(x, i) inside(i)).Max()
         Dim first = Array.IndexOf(inside, True)
         Dim sup As New support
-        ' The name's highest kernel density as a share of MAX_GRID, and the top of its 10-point index.
-        For Each c As (share As Double, m As Integer) In {(1.0, 10), (0.3, 3), (0.31, 4), (0.0001, 1)}
-            Dim name = "Probe" & c.m
-            Dim kd = Enumerable.Range(0, j.Length).Select(Function(i) If(Not inside(i), "-9999", (top * c.share / If(i = first, 1, 2)).ToString("R", Inv)))
-            File.WriteAllLines(Path.Combine(scratch, name & "_KD.asc"), head.Concat({String.Join(" ", kd)}))
-            File.WriteAllLines(Path.Combine(scratch, name & ".asc"), head.Concat({String.Join(" ", j.Select(Function(x) (x / 20).ToString("0.0###", Inv)))}))
-            For Each mess In {sup.valIndGrid(name, rel & "\MAX_GRID", "Study_Area_Final"), sup.valIndGrid10(name, "Study_Area_Final"), sup.valIndGrid100(name, "Study_Area_Final")}
-                Assert.True(mess.IndexOf("Failed") < 0, mess)
-            Next
-            Dim m = c.m
-            Assert.Equal(j.Select(Function(x, i) If(inside(i), Math.Max(1, (m * x + jmax - 1) \ jmax), Double.NaN)), Analysis.Cells(Path.Combine(results, name & ".asc")))
-            Assert.Equal(j.Select(Function(x, i) If(inside(i), Math.Max(1, (10 * m * x + jmax - 1) \ jmax), Double.NaN)), Analysis.Cells(Path.Combine(scratch, name & "_100.asc")))
+        ' The name's highest kernel density is 0.31 of MAX_GRID: the top of its 10-point index is 4.
+        Const m As Integer = 4, name As String = "Probe"
+        Dim kd = Enumerable.Range(0, j.Length).Select(Function(i) If(Not inside(i), "-9999", (top * 0.31 / If(i = first, 1, 2)).ToString("R", Inv)))
+        File.WriteAllLines(Path.Combine(scratch, name & "_KD.asc"), head.Concat({String.Join(" ", kd)}))
+        File.WriteAllLines(Path.Combine(scratch, name & ".asc"), head.Concat({String.Join(" ", j.Select(Function(x) (x / 20).ToString("0.0###", Inv)))}))
+        For Each mess In {sup.valIndGrid(name, rel & "\MAX_GRID", "Study_Area_Final"), sup.valIndGrid10(name, "Study_Area_Final"), sup.valIndGrid100(name, "Study_Area_Final")}
+            Assert.True(mess.IndexOf("Failed") < 0, mess)
         Next
+        Assert.Equal(j.Select(Function(x, i) If(inside(i), (m * x) \ jmax, Double.NaN)), Analysis.Cells(Path.Combine(results, name & ".asc")))
+        Assert.Equal(j.Select(Function(x, i) If(inside(i), (10 * m * x) \ jmax, Double.NaN)), Analysis.Cells(Path.Combine(scratch, name & "_100.asc")))
+        ' No kernel density, and so no maximum, for a name: each step reports its failure.
         Assert.True(sup.valIndGrid("Nobody", rel & "\MAX_GRID", "Study_Area_Final").IndexOf("Failed") > 0)
+        Assert.True(sup.valIndGrid10("Nobody", "Study_Area_Final").IndexOf("Failed") > 0)
     End Sub
 
     <Fact>

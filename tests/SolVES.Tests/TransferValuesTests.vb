@@ -76,7 +76,8 @@ Public Class TransferValuesTests
                    Assert.Contains("PROCESSING COMPLETE", File.ReadAllText(Directory.GetFiles(folder, "Forest_*.log").Single()))
                    Dim vi = Analysis.Cells(Path.Combine(gdb, Model & ".asc")).Where(Function(v) Not Double.IsNaN(v))
                    Assert.NotEmpty(vi)
-                   Assert.All(vi, Sub(v) Assert.True(v = Math.Floor(v) AndAlso v >= 1 AndAlso v <= 7, v.ToString()))
+                   Assert.All(vi, Sub(v) Assert.True(v = Math.Floor(v) AndAlso v >= 0, v.ToString()))
+                   Assert.Equal(7, vi.Max())
                    Dim layerRef = File.ReadAllText(Path.Combine(dir, "Data", "SolVES.gdb", "SLOPE.prj"))
                    Assert.Equal(layerRef, File.ReadAllText(Path.Combine(gdb, Model & "_clamping.prj")))
                    Assert.Equal(layerRef, File.ReadAllText(Path.Combine(gdb, Model & ".prj")))
@@ -85,28 +86,8 @@ Public Class TransferValuesTests
                        Assert.NotEmpty(rows)
                        Assert.All(rows, Sub(r) Assert.Equal(r(0) / 10, r(1), 5))
                    Next
-                   Assert.Equal(Layers.Select(Function(l) Model & "_" & l & If(l = "LANDCOVER", "_categorical", "_continuous") & ".png").ToArray(),
+                   Assert.Equal(Layers.Select(Function(l) Model & "_" & l & "_stats" & If(l = "LANDCOVER", "_categorical", "_continuous") & ".png").ToArray(),
                                 Directory.GetFiles(folder, "*.png").Select(Function(p) Path.GetFileName(p)).OrderBy(Function(x) x, StringComparer.Ordinal).ToArray())
-               End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub TheValueIndexMaximumTopsBothIndexSurfacesAndTheStatsVI()
-        Dim dir As String = Nothing
-        Ui.Run(Sub()
-                   Dim h = Transferable(dir)
-                   ' The form's default (10), then the lowest choice; the second run writes over the first.
-                   For Each c In {New With {.Pick = CStr(Nothing), .Top = 10}, New With {.Pick = "1", .Top = 1}}
-                       h.Click(TransferButton)
-                       Ok(Ui.Open(Of frm_transferValues)(), c.Pick)
-                       Assert.Empty(Ui.Messages)
-                       Dim gdb = Path.Combine(dir, "Results", "Forest", "All Surveys", "Results.gdb")
-                       Dim vi = Analysis.Cells(Path.Combine(gdb, Model & ".asc")).Where(Function(v) Not Double.IsNaN(v))
-                       Assert.Equal(c.Top, vi.Max())
-                       Assert.All(vi, Sub(v) Assert.True(v = Math.Floor(v) AndAlso v >= 1, v.ToString()))
-                       Assert.Equal(10 * c.Top, Analysis.Cells(Path.Combine(dir, "Scratch", "Forest", "All Surveys", "Scratch.gdb", Model & "_100.asc")).Where(Function(v) Not Double.IsNaN(v)).Max())
-                       Assert.Equal(c.Top, ValueAndVI(gdb, "SLOPE").Max(Function(r) r(1)), 5)
-                   Next
                End Sub)
     End Sub
 

@@ -75,11 +75,10 @@ Public Class ViewResultsTests
                                  "Background", "Background/HILLSHADE"}, Layers(maps(0)))
                    Assert.Equal("Locator Map", maps(1).Name)
                    Assert.Equal({"Study Area", "STATES"}, Layers(maps(1)))
-                   ' The value index 1..10 gives the classes 1 to 10, labelled 1 - Low to 10 - High.
+                   ' The value index 0..10 gives the classes of the values 1 to 10, labelled 1 - Low to 10 - High; value 0 has none.
                    Dim uv = CType(CType(CType(maps(0).Layer(2), ICompositeLayer).Layer(0), IRasterLayer).Renderer, IRasterUniqueValueRenderer)
-                   Assert.Equal({"1 - Low", "2", "3", "4", "5", "6", "7", "8", "9", "10 - High"}, Enumerable.Range(1, uv.ClassCount(0) - 1).Select(Function(i) uv.Label(0, i)).ToArray())
-                   Assert.StartsWith("unique values of Value: 1 - Low = 1 ", uv.ToString())
-                   Assert.Contains("; 10 - High = 10 ", uv.ToString())
+                   Assert.Equal(Enumerable.Range(1, 10).Select(Function(i) i & If(i = 1, " - Low", If(i = 10, " - High", "")) & " = " & i),
+                                uv.ToString().Substring("unique values of Value: ".Length).Split({"; "}, StringSplitOptions.None).Select(Function(c) c.Substring(0, c.IndexOf(" RGB"))))
                    Assert.Equal({"frame Value Map", "surround Alternating Scale Bar", "surround North Arrow", "picture", "frame Locator Map",
                                  "graph Aesthetic_DIST_WATER_stats", "graph Aesthetic_ELEVATION_stats", "graph Aesthetic_LANDCOVER_stats",
                                  "graph Aesthetic_SLOPE_stats", "Forest", Group, "Aesthetic", "Aesthetic"}.Concat(Fit(dir, "Aesthetic")).Concat(Note).ToArray(),
@@ -99,7 +98,7 @@ Public Class ViewResultsTests
                    Dim res = Path.Combine(dir, "Results", "Forest", Group)
                    For Each x In {"X1", "X2", "X3"}
                        File.Copy(Path.Combine(res, "Results.gdb", "Cultural_SLOPE_stats.csv"), Path.Combine(res, "Results.gdb", "Cultural_" & x & "_stats.csv"))
-                       File.Copy(Path.Combine(res, "Cultural_SLOPE_continuous.png"), Path.Combine(res, "Cultural_" & x & "_continuous.png"))
+                       File.Copy(Path.Combine(res, "Cultural_SLOPE_stats_continuous.png"), Path.Combine(res, "Cultural_" & x & "_stats_continuous.png"))
                    Next
                    File.Delete(Path.Combine(dir, "Data", "images", "valueIndex.jpg"))
                    Ui.Messages.Clear()
