@@ -9,12 +9,13 @@ Public Class AggValueLayers
     Private pDoc As IMxDocument
 
     Public Sub New()
-        ' The form opens when the host constructs this button, not on a click.
-        m_application = My.ArcMap.Application
-        Dim form As New frmAVL
-        form.Show()
     End Sub
 
     Protected Overrides Sub OnUpdate()
+    End Sub
+    Protected Overrides Sub OnClick()
+        m_application = My.ArcMap.Application
+        Dim form As New frmAVL
+        form.Show()
     End Sub
 End Class

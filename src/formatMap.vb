@@ -843,7 +843,7 @@ Public Class formatMap
             End If
 
             pSeries.Name = strTable
-            pSeries.SourceData = pTable
+            pSeries.SourceData = pStandAloneTab
             pSeries.SetField(0, strValue)
             pSeries.SetField(1, strLabel)
             pSeries.InLegend = False
@@ -1197,15 +1197,16 @@ Public Class formatMap
                     pSpFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
                     pFeatCurs = pFC.Search(pSpFilter, True)
                     pFeat = pFeatCurs.NextFeature()
-                    ' pFeat.Extent is read before the Nothing check. A study-area feature that
-                    ' intersects no locator boundary raises here, and the function shows the
-                    ' error and returns False.
-                    pRect = pFeat.Extent
+                    ' pRect starts at the first intersecting boundary and then grows with every
+                    ' later one, for this and every other study-area feature. A feature that
+                    ' intersects no boundary adds nothing.
+                    If pRect Is Nothing AndAlso pFeat IsNot Nothing Then pRect = pFeat.Extent
 
                     Do Until pFeat Is Nothing
                         pRect.Union(pFeat.Extent)
                         pFeat = pFeatCurs.NextFeature()
                     Loop
+                    ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeatCurs)
 
                     pFeature = pFeatCursor.NextFeature()
 
@@ -1265,9 +1266,10 @@ Public Class formatMap
             pSimpleFillSym2.Style = esriSimpleFillStyle.esriSFSHollow
             pSimpRen2.Symbol = pSimpleFillSym2
 
-            ' Without locator boundaries, the locator extent is the study area's own area of
-            ' interest.
-            If locBnd = "" Then
+            ' Without locator boundaries, or when no boundary intersects the study area, the
+            ' locator extent is the study area's own area of interest.
+            ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeatCursor)
+            If locBnd = "" Or pRect Is Nothing Then
                 pRect = pFeatLayerSA.AreaOfInterest
             End If
             ' expand the locator map extent 50 km beyond the bounding box
@@ -1334,14 +1336,13 @@ Public Class formatMap
                 If pSubDataset.Category = "File Geodatabase Table" Then
                     'get the graph name
                     For Each strFileName In graphPath
-                        If strFileName.IndexOf(valLay) <> -1 Then
+                        If Path.GetFileName(strFileName).IndexOf(valLay) <> -1 Then
                             ' Splits a graph file path into its table name and graph type. For
                             ' name "Run1" and file
                             ' "...\Results\P\Run1\slope_ValA_continuous.png", imgName is
                             ' "slope_ValA_continuous.png", tn is "slope_ValA" and valField is
-                            ' "continuous". The offset comes from the first occurrence of name
-                            ' in the full path.
-                            imgName = strFileName.Substring(strFileName.IndexOf(name) + name.Length + 1)
+                            ' "continuous".
+                            imgName = Path.GetFileName(strFileName)
                             tn = imgName.Substring(0, imgName.Length - (imgName.Length - imgName.LastIndexOf("_")))
                             valField = strFileName.Substring(strFileName.LastIndexOf("_") + 1, strFileName.Length - strFileName.LastIndexOf("_") - 5)
                             ' A results table is graphed when its name contains tn, so one
@@ -1484,6 +1485,7 @@ Public Class formatMap
                     Exit While
                 End If
             End While
+            r.Close()
         End If
 
         pDoc.UpdateContents()

@@ -87,7 +87,7 @@ Public Class frmAVL
 
         If cb_svtSS.Text = "" Then
             MsgBox("Social Value Type or Survey Subgroup is required")
-
+            ok = False
         End If
 
         'First count the selected value layers
@@ -173,10 +173,11 @@ Public Class frmAVL
                 MsgBox("Cancelled")
                 Return
             Catch ex As Exception
+                GlobalMod.m_application.Visible = True
                 MsgBox("Error processing: " & ex.Message)
                 ' On failure the message box text is saved as the log, under the same prefix but
                 ' without "Aggregate_".
-                LogFS = New FileStream(logFile & Format(Now, "yyyyMMddhhmm") & ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New FileStream(logFile & Format(Now, "yyyyMMddHHmm") & ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess5.Text)
                 pLogStream.Close()
@@ -186,7 +187,7 @@ Public Class frmAVL
             'write to the message box on the interface
             mes = "PROCESSING ENDED " & Now
             tb_mess5.AppendText(mes & vbNewLine & vbNewLine)
-            LogFS = New FileStream(logFile & "Aggregate_" & Format(Now, "yyyyMMddhhmm") & ".log", FileMode.Create, FileAccess.Write)
+            LogFS = New FileStream(logFile & "Aggregate_" & Format(Now, "yyyyMMddHHmm") & ".log", FileMode.Create, FileAccess.Write)
             pLogStream = New StreamWriter(LogFS)
             pLogStream.WriteLine(tb_mess5.Text)
             pLogStream.Close()

@@ -235,10 +235,10 @@ Public Class frmAnalyzeData
         ' one click; processing starts only if it stays True. An extent mismatch or an error
         ' leaves at once instead.
         Dim passed As Boolean = True
+        ' Double, so a fractional size such as "25.4" is kept.
+        Dim outCell As Double
         ' Long, so the text is rounded on conversion: "25.4" becomes 25, and halves go to the even
         ' number, so "24.5" becomes 24 and "25.5" becomes 26.
-        Dim outCell As Long
-        ' Rounded to a whole number the same way as outCell.
         Dim searchRad As Long
         Dim filQueryUse As String = ""
         Dim filQueryAtt As String = ""
@@ -455,6 +455,7 @@ Public Class frmAnalyzeData
                 support.setFocus()
 
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("Error processing: " & ex.Message)
                 Exit Sub
             End Try
@@ -643,7 +644,7 @@ Public Class frmAnalyzeData
                     support.RmJn(HomeDir & scratchGDB & "\USE_ATTITUDE_VIEW", "USE_TYPES")
                     If useVATable Then
                         support.RmJn(HomeDir & scratchGDB & "\VAL_ALLOC_VIEW", "USE_ATTITUDE")
-                        support.RmJn(HomeDir & scratchGDB & "\VAL_ALLOC__VIEW", "VALUE_TYPES")
+                        support.RmJn(HomeDir & scratchGDB & "\VAL_ALLOC_VIEW", "VALUE_TYPES")
                         support.RmJn(HomeDir & scratchGDB & "\SurveyPointsLayer", "VALUE_ALLOCATION_SUM")
                     End If
                     support.RmJn(HomeDir & scratchGDB & "\SurveyPointsLayer", "Value_Types")
@@ -1106,10 +1107,11 @@ Public Class frmAnalyzeData
                 MsgBox("Cancelled")
                 Exit Sub
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("Error processing: " & ex.Message)
-                ' The log name is logFile plus a stamp to the minute, with hh as the 12-hour hour;
+                ' The log name is logFile plus a stamp to the minute, with HH as the 24-hour hour;
                 ' FileMode.Create replaces any log already there with the same name.
-                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
+                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
                 pLogStream = New IO.StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess.Text)
                 pLogStream.Close()
@@ -1159,8 +1161,9 @@ Public Class frmAnalyzeData
                 MsgBox("Cancelled")
                 Exit Sub
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("Error deleting fields " & ex.Message)
-                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
+                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
                 pLogStream = New IO.StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess.Text)
                 pLogStream.Close()
@@ -1182,8 +1185,9 @@ Public Class frmAnalyzeData
                 MsgBox("Cancelled")
                 Exit Sub
             Catch ex As Exception
+                m_application.Visible = True
                 ' A failed CSV export is only logged, with no message box.
-                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
+                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
                 pLogStream = New IO.StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess.Text)
                 pLogStream.Close()
@@ -1236,8 +1240,9 @@ Public Class frmAnalyzeData
                 MsgBox("Cancelled")
                 Exit Sub
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("Error looping through environmental layers " & ex.Message)
-                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
+                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
                 pLogStream = New IO.StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess.Text)
                 pLogStream.Close()
@@ -1301,8 +1306,9 @@ Public Class frmAnalyzeData
                 MsgBox("Cancelled")
                 Exit Sub
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("Error resampling rasters " & ex.Message)
-                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
+                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
                 pLogStream = New IO.StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess.Text)
                 pLogStream.Close()
@@ -1319,7 +1325,7 @@ Public Class frmAnalyzeData
             mess = "PROCESSING COMPLETE " & Now()
             tb_mess.AppendText(mess & vbNewLine & vbNewLine)
             ''Write a log file if the task is completed sucessfully with no errors, and write it to a log folder located within the results location.
-            LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
+            LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
             pLogStream = New IO.StreamWriter(LogFS)
             pLogStream.WriteLine(tb_mess.Text)
             pLogStream.Close()
@@ -1428,7 +1434,7 @@ Public Class frmAnalyzeData
         Catch ex As Exception
             MsgBox("Error calculating statistics " & ex.ToString)
             tb_mess.AppendText(ex.Message & vbNewLine & vbNewLine)
-            LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
+            LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", IO.FileMode.Create, IO.FileAccess.Write)
             pLogStream = New IO.StreamWriter(LogFS)
             pLogStream.WriteLine(tb_mess.Text)
             pLogStream.Close()

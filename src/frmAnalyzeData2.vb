@@ -85,6 +85,7 @@ Public Class frmAnalyzeData2
             i = i + 1
             row = cur.NextRow
         Loop
+        ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(cur)
     End Sub
 
     ' Function: Cancel out of the program
@@ -212,10 +213,11 @@ Public Class frmAnalyzeData2
                 MsgBox("Cancelled")
                 Return
             Catch anExc As Exception
+                m_application.Visible = True
                 tb_mess2.AppendText("Error processing 10-point index " & CrLf & CrLf)
                 ' Every failure branch writes the whole message box text to a new log named by
                 ' time to the minute. FileMode.Create overwrites a log with the same name.
-                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddhhmm") + ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddHHmm") + ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess2.Text)
                 pLogStream.Close()
@@ -238,12 +240,12 @@ Public Class frmAnalyzeData2
                 ' writebackgroundpredictions produces the _backgroundPredictions.csv files read
                 ' later. -mx900m sets the Java heap to 900 MB.
                 If threshFeat Then
-                    pTxtStream.WriteLine("java -mx900m -jar " + HomeDir + "\Maxent\maxent.jar samplesfile=" + samplePath + _
+                    pTxtStream.WriteLine("java -mx900m -jar """ + HomeDir + "\Maxent\maxent.jar"" samplesfile=" + samplePath + _
                     " environmentallayers=" + envPath + " outputdirectory=" + outPath + " " + typeTog + " " + tempRS + " responsecurves " + _
                     "jackknife randomtestpoints=25 writebackgroundpredictions nowarnings nopictures noaskoverwrite " + _
                     "noremoveduplicates writeplotdata autorun")
                 Else
-                    pTxtStream.WriteLine("java -mx900m -jar " + HomeDir + "\Maxent\maxent.jar samplesfile=" + samplePath + _
+                    pTxtStream.WriteLine("java -mx900m -jar """ + HomeDir + "\Maxent\maxent.jar"" samplesfile=" + samplePath + _
                     " environmentallayers=" + envPath + " outputdirectory=" + outPath + " " + typeTog + " " + tempRS + " responsecurves " + _
                     "jackknife randomtestpoints=25 writebackgroundpredictions nowarnings nopictures noaskoverwrite " + _
                     "noremoveduplicates writeplotdata nothreshold autorun")
@@ -265,13 +267,15 @@ Public Class frmAnalyzeData2
                 tb_mess2.AppendText("...Maxent ended" & CrLf & CrLf)
                 ProgressBar1.Value += 1
             Catch anExc As ObjectDisposedException
-                proc.Kill()
+                ' Nothing to stop when Maxent was not started or has already ended.
+                If proc IsNot Nothing AndAlso Not proc.HasExited Then proc.Kill()
                 MsgBox("Cancelled")
                 Return
             Catch anExc As Exception
+                m_application.Visible = True
                 MsgBox("Error processing maxent.bat")
                 tb_mess2.AppendText("Error processing maxent " & CrLf & CrLf)
-                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddhhmm") + ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddHHmm") + ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess2.Text)
                 pLogStream.Close()
@@ -326,8 +330,9 @@ Public Class frmAnalyzeData2
                 MsgBox("Cancelled")
                 Return
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("error getting files " + ex.Message)
-                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddhhmm") + ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddHHmm") + ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess2.Text)
                 pLogStream.Close()
@@ -397,8 +402,9 @@ Public Class frmAnalyzeData2
                 Loop
 
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("error calculating landscape metrics " + ex.Message)
-                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddhhmm") + ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddHHmm") + ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess2.Text)
                 pLogStream.Close()
@@ -425,15 +431,21 @@ Public Class frmAnalyzeData2
                     valSplit = lineIn.Split(",")
                     resClass = valSplit(0)
                     ' TryParse uses the current culture. A non-numeric AUC ends the whole run at
-                    ' this point.
+                    ' this point, closing both files.
                     tf = Double.TryParse(valSplit(5), TrnAuc)
                     If tf = False Then
                         MsgBox("Training AUC is not a number")
+                        pOutStream.Close()
+                        pCVSStream.Close()
+                        m_application.Visible = True
                         Return
                     End If
                     tf = Double.TryParse(valSplit(8), TestAuc)
                     If tf = False Then
                         MsgBox("Test AUC is not a number")
+                        pOutStream.Close()
+                        pCVSStream.Close()
+                        m_application.Visible = True
                         Return
                     End If
 
@@ -566,8 +578,14 @@ Public Class frmAnalyzeData2
                 Next
                 ProgressBar1.Value += 1
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("error reading and writing maxent data " + ex.Message)
-                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddhhmm") + ".log", FileMode.Create, FileAccess.Write)
+                ' The files this step left open are closed, so they are not held locked.
+                If pCVSStream IsNot Nothing Then pCVSStream.Close()
+                If pOutStream IsNot Nothing Then pOutStream.Close()
+                If pOutTrnStream IsNot Nothing Then pOutTrnStream.Close()
+                If pOutTestStream IsNot Nothing Then pOutTestStream.Close()
+                LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddHHmm") + ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess2.Text)
                 pLogStream.Close()
@@ -586,7 +604,7 @@ Public Class frmAnalyzeData2
 
             mess2 = "PROCESSING COMPLETE " + Now
             tb_mess2.AppendText(mess2 + CrLf + CrLf)
-            LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddhhmm") + ".log", FileMode.Create, FileAccess.Write)
+            LogFS = New FileStream(logFile + Format(Now(), "yyyyMMddHHmm") + ".log", FileMode.Create, FileAccess.Write)
             pLogStream = New StreamWriter(LogFS)
             pLogStream.WriteLine(tb_mess2.Text)
             pLogStream.Close()

@@ -32,6 +32,7 @@ Public Class frmCDVL
         Dim svtFiles As String() = Directory.GetFiles(HomeDir & maxentData & "\Output", "*.asc")
         Dim svfile As String
         Dim svname As String = Nothing
+        cb_valLayName.Items.Clear()
         For Each svfile In svtFiles
             If svfile.IndexOf("_clamping.") = -1 Then
                 svname = svfile.Substring(0, svfile.Length - 4)
@@ -89,8 +90,8 @@ Public Class frmCDVL
 
 
             Dim lPixel_count As Double
-            ' Hides the main application window during processing. The success path and Cancel
-            ' show it again.
+            ' Hides the main application window during processing. The success path, the error
+            ' handlers and Cancel show it again.
             m_application.Visible = False
 
             pMessage = "PROCESSING STARTED " & Now
@@ -105,7 +106,7 @@ Public Class frmCDVL
                 Dim bHasTable As Boolean
                 pRasterBand.HasTable(bHasTable)
                 If bHasTable = False Then
-                    Exit Sub
+                    Throw New Exception(dvLayerName & " has no attribute table")
                 End If
 
                 pTable = pRasterBand.AttributeTable
@@ -126,10 +127,11 @@ Public Class frmCDVL
                 MsgBox("Cancelled")
                 Exit Sub
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("Error getting count " & ex.Message)
                 ' The log holds the whole message box text, so it includes every step logged
                 ' before the failure.
-                LogFS = New FileStream(logFile & "CalcDollarVal_" & Format(Now, "yyyyMMddhhmm") & ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New FileStream(logFile & "CalcDollarVal_" & Format(Now, "yyyyMMddHHmm") & ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New StreamWriter(LogFS)
                 tb_mess4.AppendText(ex.Message & vbCrLf & vbCrLf)
                 pLogStream.WriteLine(tb_mess4.Text)
@@ -164,8 +166,9 @@ Public Class frmCDVL
                 MsgBox("Cancelled")
                 Exit Sub
             Catch ex As Exception
+                m_application.Visible = True
                 MsgBox("Error processing: " & ex.Message)
-                LogFS = New FileStream(logFile & "CalcDollarVal_" & Format(Now, "yyyyMMddhhmm") & ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New FileStream(logFile & "CalcDollarVal_" & Format(Now, "yyyyMMddHHmm") & ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess4.Text)
                 pLogStream.Close()
@@ -177,7 +180,7 @@ Public Class frmCDVL
 
             ' FileMode.Create overwrites any log of the same name, so two runs within the same
             ' minute leave one log.
-            LogFS = New FileStream(logFile & "CalcDollarVal_" & Format(Now, "yyyyMMddhhmm") & ".log", FileMode.Create, FileAccess.Write)
+            LogFS = New FileStream(logFile & "CalcDollarVal_" & Format(Now, "yyyyMMddHHmm") & ".log", FileMode.Create, FileAccess.Write)
             pLogStream = New StreamWriter(LogFS)
             pLogStream.WriteLine(tb_mess4.Text)
             pLogStream.Close()

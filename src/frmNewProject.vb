@@ -124,9 +124,11 @@ Public Class frmNewProject
         Try
 
 
-            ' Setting the text raises TextChanged, which reloads both lists from the geodatabase.
+            ' A chosen folder is a complete path, so both lists are reloaded from its geodatabase
+            ' at once.
             If FolderBrowser.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 Me.tb_HomeDir.Text = FolderBrowser.SelectedPath
+                tb_HomeDir_Validated(tb_HomeDir, EventArgs.Empty)
 
 
             End If
@@ -139,10 +141,10 @@ Public Class frmNewProject
     End Sub
 
     ''' <summary>
-    ''' This runs on every change to the text, including each keystroke, so partial paths reach the
-    ''' existence check below.
+    ''' This runs when the user leaves the box and after browsing, not on each keystroke, so only a
+    ''' finished path reaches the existence check below.
     ''' </summary>
-    Private Sub tb_HomeDir_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tb_HomeDir.TextChanged
+    Private Sub tb_HomeDir_Validated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tb_HomeDir.Validated
 
         Dim pWrksapce As IWorkspace
         Dim pWrksapceFact As IWorkspaceFactory
@@ -158,11 +160,18 @@ Public Class frmNewProject
         'This is the workspace name and path
         Dim sFileName As String = tb_HomeDir.Text & "\Data\SolVES.gdb"
 
-        ' HomeDir follows the text even when the geodatabase check below fails.
+        ' HomeDir follows the text even when the geodatabase check below fails. An empty box, as
+        ' when the dialog is closed before a folder is entered, leaves HomeDir and the lists as
+        ' they are.
         Try
+            If tb_HomeDir.Text = "" Then Exit Sub
 
             'Get the homeDir
             HomeDir = tb_HomeDir.Text
+
+            ' The lists hold only the datasets of this folder.
+            cb_ValMapBack.Items.Clear()
+            cb_locBnd.Items.Clear()
 
             'Now check to make sure SolVES.gdb exists
             If Not IO.Directory.Exists(HomeDir & "\Data\SolVES.gdb") Then

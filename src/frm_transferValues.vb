@@ -216,11 +216,11 @@ Public Class frm_transferValues
             spatR = geoSL.SpatialReference
         End If
 
-        'modify progress bar
-        ProgressBar1.Maximum += 2 * lCnt
-        ProgressBar1.Width += 20 * lCnt
-
         If flagCont Then
+            'modify progress bar
+            ProgressBar1.Maximum += 2 * lCnt
+            ProgressBar1.Width += 20 * lCnt
+
             started = True
             bt_OK.Enabled = False
 
@@ -238,7 +238,8 @@ Public Class frm_transferValues
             End If
 
 
-            ' ArcMap stays hidden while processing and is shown again on completion or Cancel.
+            ' ArcMap stays hidden while processing and is shown again on completion, on an error
+            ' or by Cancel.
             m_application.Visible = False
 
             'start log process
@@ -260,9 +261,8 @@ Public Class frm_transferValues
 
             Try
                 'output cell size
-                Dim outCellSize As Long
-                ' Assigning the text to a Long rounds fractional sizes to a whole number of
-                ' meters. For example, "30.6" becomes 31.
+                Dim outCellSize As Double
+                ' A Double keeps fractional sizes: "30.6" stays 30.6 meters.
                 outCellSize = tb_outClSz.Text
 
                 'provide value settings
@@ -346,10 +346,11 @@ Public Class frm_transferValues
                 MsgBox("Cancelled")
                 Exit Sub
             Catch exG As System.Exception
+                m_application.Visible = True
                 MsgBox("Error looping through environmental layers. " & exG.Message)
                 ' The log name is the logFile prefix plus a minute timestamp and ".log".
                 ' FileMode.Create overwrites a log written in the same minute.
-                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New System.IO.StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess3.Text)
                 pLogStream.Close()
@@ -402,9 +403,10 @@ Public Class frm_transferValues
                 MsgBox("Cancelled")
                 Exit Sub
             Catch exS As System.Exception
+                m_application.Visible = True
                 MsgBox("Error processing maxent.bat")
                 tb_mess3.AppendText("Error processing maxent.bat." & vbNewLine & vbNewLine)
-                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New System.IO.StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess3.Text)
                 pLogStream.Close()
@@ -491,8 +493,9 @@ Public Class frm_transferValues
                 MsgBox("Cancelled")
                 Exit Sub
             Catch ex As System.Exception
+                m_application.Visible = True
                 MsgBox("Error: " & ex.Message)
-                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", FileMode.Create, FileAccess.Write)
+                LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", FileMode.Create, FileAccess.Write)
                 pLogStream = New System.IO.StreamWriter(LogFS)
                 pLogStream.WriteLine(tb_mess3.Text)
                 pLogStream.Close()
@@ -506,7 +509,7 @@ Public Class frm_transferValues
             mess3 = "PROCESSING COMPLETE " & Now()
             tb_mess3.AppendText(mess3 & vbNewLine & vbNewLine)
             ' On success the whole message box text is saved as the log.
-            LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddhhmm") & ".log", FileMode.Create, FileAccess.Write)
+            LogFS = New System.IO.FileStream(logFile & Format(Now(), "yyyyMMddHHmm") & ".log", FileMode.Create, FileAccess.Write)
             pLogStream = New System.IO.StreamWriter(LogFS)
             pLogStream.WriteLine(tb_mess3.Text)
             pLogStream.Close()

@@ -218,7 +218,7 @@ Namespace ESRI.ArcGIS.CartoUI
             Index = m_sort.Count - 1
         End Sub
 
-        ''' <summary>Reads the numeric rows of the source (a table, feature layer or standalone table) that the where clause selects, in the sort order.</summary>
+        ''' <summary>Reads the numeric rows of the source (a table, feature layer or standalone table) that the where clause and a standalone table's definition expression select, in the sort order.</summary>
         Public Sub Load()
             Points = New List(Of PointF)
             Dim table As ITable = TryCast(SourceData, ITable)
@@ -227,8 +227,11 @@ Namespace ESRI.ArcGIS.CartoUI
             If table Is Nothing Then Return
             Dim yi As Integer = table.FindField(GetField(0)), xi As Integer = table.FindField(GetField(1))
             If yi < 0 Then Return
+            ' A standalone table's definition expression selects its rows as the where clause does.
+            Dim def As ITableDefinition = TryCast(SourceData, ITableDefinition)
+            Dim where As String = String.Join(" and ", {If(def Is Nothing, "", def.DefinitionExpression), WhereClause}.Where(Function(w) Not String.IsNullOrEmpty(w)))
             Dim filter As IQueryFilter = Nothing
-            If Not String.IsNullOrEmpty(WhereClause) Then filter = New QueryFilter With {.WhereClause = WhereClause}
+            If where <> "" Then filter = New QueryFilter With {.WhereClause = where}
             Dim rows As New List(Of IRow)
             Dim cursor As ICursor = table.Search(filter, False)
             Dim r As IRow = cursor.NextRow()

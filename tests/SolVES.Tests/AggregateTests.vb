@@ -12,8 +12,8 @@ Public Class AggregateTests
     End Sub
 
     ''' <summary>Opens the form from its button on a new host, picks the subgroup and checks the layers.</summary>
-    Private Function Open(ByVal ParamArray layers As String()) As frmAVL
-        Home.Load().Click("VELVATEC_SolVES_v3_AggValueLayers")
+    Private Function Open(ByVal h As ArcMap.Host, ByVal ParamArray layers As String()) As frmAVL
+        h.Click("VELVATEC_SolVES_v3_AggValueLayers")
         Dim f = Ui.Open(Of frmAVL)()
         Dim groups = Ui.Ctl(Of ComboBox)(f, "cb_svtSS")
         Assert.Equal({"All Surveys"}, groups.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToArray())
@@ -28,7 +28,7 @@ Public Class AggregateTests
     Public Sub CheckedLayersGiveTheirMeanAsAggregateAndALog()
         Dim layers = {"Aesthetic", "Cultural", "Spiritual"}
         Ui.Run(Sub()
-                   Dim f = Open(layers)
+                   Dim f = Open(Home.Load(), layers)
                    Ui.Ctl(Of Button)(f, "bt_OK").PerformClick()
                    Assert.Empty(Ui.Messages)
                    Assert.Null(Ui.Open(Of frmAVL)())
@@ -50,14 +50,16 @@ Public Class AggregateTests
     End Sub
 
     <Fact>
-    Public Sub FewerThanTwoCheckedShowsItsMessageAndWritesNothing()
+    Public Sub FewerThanTwoCheckedShowsItsMessageAndWritesNothingAndTheButtonOpensTheFormAgain()
         Dim before = Directory.GetFiles(a.Dir, "*", SearchOption.AllDirectories)
         Ui.Run(Sub()
-                   Dim f = Open("Cultural")
+                   Dim h = Home.Load()
+                   Dim f = Open(h, "Cultural")
                    Ui.Ctl(Of Button)(f, "bt_OK").PerformClick()
                    Assert.Equal({"At least two Value Layers are required."}, Ui.Messages.ToArray())
                    Assert.True(f.Visible)
                    f.Close()
+                   Open(h).Close()
                End Sub)
         Assert.Equal(before, Directory.GetFiles(a.Dir, "*", SearchOption.AllDirectories))
     End Sub

@@ -11,15 +11,15 @@ Public Class AnalyzeDataTests
     <Fact>
     Public Sub BySurveySubgroupFromTheButton()
         Dim rows As String() = Nothing
-        ' Hunting with Favor and no weighting: only that subgroup's points are kept.
-        Dim dir = Run(Function(h) Analysis.First(h, "Hunting", "Favor or Strongly Favor", weighted:=False, cellSize:="500", categorical:="LANDCOVER"), rows)
+        ' Hunting with Favor and no weighting: only that subgroup's points are kept, on cells of 450.5 m.
+        Dim dir = Run(Function(h) Analysis.First(h, "Hunting", "Favor or Strongly Favor", weighted:=False, cellSize:="450.5", categorical:="LANDCOVER"), rows)
         Dim area = Shape(Data(dir, "Study_Area"))
         Dim vt = Data(dir, "VALUE_TYPES").Rows.ToDictionary(Function(r) r(1), Function(r) r(2))
         ' USE_ID 3 is Hunting, ATTITUDE_ID 1 is FAVOR.
         Dim surveys = Data(dir, "USE_ATTITUDE").Rows.Where(Function(r) CInt(r(2)) = 3 AndAlso CInt(r(3)) = 1).Select(Function(r) r(1)).ToList()
         Dim expected = Data(dir, "survey_points").Rows.Where(Function(p) surveys.Contains(p(2)) AndAlso area.Contains(CType(p(1), Geometry))).Select(Function(p) Entry(p(1), vt(p(3)))).ToList()
         Assert.Equal(29, expected.Count)
-        Dim res = CheckRun(dir, "Hunting_FAVOR", expected, "VALUE_TYPES_VALUE_NAME", area, 500, rows)
+        Dim res = CheckRun(dir, "Hunting_FAVOR", expected, "VALUE_TYPES_VALUE_NAME", area, 450.5, rows)
         ' LANDCOVER is categorical, resampled to the nearest cell: only its classes remain.
         Assert.Equal({1.0, 2.0, 3.0, 4.0}, AsciiGrid.Load(Path.Combine(res, "Maxent_Data", "Environmental", "LANDCOVER.asc")).ValueCounts().Keys)
     End Sub
@@ -44,7 +44,8 @@ Public Class AnalyzeDataTests
     Public Sub TheFormsMessagesAndAFailingStepStopTheRun()
         Ui.Run(Sub()
                    Dim dir As String = Nothing
-                   Analysis.Project(dir).Click("VELVATEC_SolVES_v3_AnalyzeData")
+                   Dim h = Analysis.Project(dir)
+                   h.Click("VELVATEC_SolVES_v3_AnalyzeData")
                    Dim f = Ui.Open(Of frmAnalyzeData)(), ok = Ui.Ctl(Of Button)(f, "bt_OK")
                    Dim boxes = Ui.Ctl(Of SplitContainer)(f, "SplitContainer1").Panel1.Controls.OfType(Of CheckBox)().ToList()
                    Dim check = Sub(n As String) Ui.Ctl(Of RadioButton)(f, n).Checked = True
@@ -78,6 +79,7 @@ Public Class AnalyzeDataTests
                    Dim res = Path.Combine(dir, "Results", "Forest", "All Surveys")
                    Assert.StartsWith("Error processing: Processing failed...", Ui.Messages.Single())
                    Assert.Contains("Failed to execute (AddJoin)", File.ReadAllText(Directory.GetFiles(res, "Forest_*.log").Single()))
+                   Assert.True(h.Application.Visible)
                    Assert.Null(Ui.Open(Of frmAnalyzeData2)())
                    f.Close()
                End Sub)
@@ -131,7 +133,7 @@ Public Class AnalyzeDataTests
 
     ''' <summary>Checks a run's outputs against the expected points (x, y, name); returns its results folder.</summary>
     Private Shared Function CheckRun(ByVal dir As String, ByVal group As String, ByVal expected As List(Of Tuple(Of Double, Double, String)),
-                                     ByVal nameField As String, ByVal area As Geometry, ByVal cell As Integer, ByVal rows As String()) As String
+                                     ByVal nameField As String, ByVal area As Geometry, ByVal cell As Double, ByVal rows As String()) As String
         Dim res = Path.Combine(dir, "Results", "Forest", group), scratch = Path.Combine(dir, "Scratch", "Forest", group, "Scratch.gdb")
         Dim final = Shape(GdbTable.Load(Path.Combine(res, "Results.gdb", "Study_Area_Final")))
         Assert.Equal(area.Area, final.Area, 0)

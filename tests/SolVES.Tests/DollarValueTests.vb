@@ -11,8 +11,8 @@ Public Class DollarValueTests
         a = fixture
     End Sub
 
-    Private Shared Function Open() As frmCDVL
-        Home.Load().Click("VELVATEC_SolVES_v3_CalcDollarValueLayers")
+    Private Shared Function Open(Optional ByVal h As ArcMap.Host = Nothing) As frmCDVL
+        Call If(h, Home.Load()).Click("VELVATEC_SolVES_v3_CalcDollarValueLayers")
         Return Ui.Open(Of frmCDVL)()
     End Function
 
@@ -73,5 +73,31 @@ Public Class DollarValueTests
                       ({"Total Dollar Amount is required"}),
                       ({"Total Dollar Amount must be numeric"})}, seen)
         Assert.Equal(before, Directory.GetFiles(a.Dir, "*", SearchOption.AllDirectories))
+    End Sub
+
+    <Fact>
+    Public Sub AFailingStepShowsItsErrorAndTheApplicationAgainAndTheButtonOpensTheFormAgain()
+        ' Recreation's layer as a float grid, which has no attribute table; Spiritual without its Maxent surface in Scratch.
+        File.Copy(Path.Combine(a.Group, "Maxent_Data", "Output", "Recreation.asc"), Path.Combine(a.Group, "Results.gdb", "Recreation.asc"), True)
+        File.Delete(Path.Combine(a.Dir, "Scratch", "Forest", "All Surveys", "Scratch.gdb", "Spiritual.asc"))
+        Dim seen As New List(Of String)
+        Ui.Run(Sub()
+                   Dim h = Home.Load()
+                   Open(h).Close()
+                   Dim f = Open(h)
+                   Ui.Ctl(Of ComboBox)(f, "cb_svtSS").SelectedIndex = 0
+                   Ui.Ctl(Of TextBox)(f, "tb_totDolAmnt").Text = "1000"
+                   For Each layer In {"Recreation", "Spiritual"}
+                       Ui.Messages.Clear()
+                       Ui.Ctl(Of ComboBox)(f, "cb_valLayName").SelectedItem = layer
+                       Ui.Ctl(Of Button)(f, "bt_OK").PerformClick()
+                       seen.Add(String.Join(" | ", Ui.Messages).Split({vbCr, vbLf}, StringSplitOptions.None)(0) & ", shown: " & h.Application.Visible)
+                   Next
+                   f.Close()
+               End Sub)
+        Assert.Equal({"Error getting count Recreation has no attribute table, shown: True", "Error processing: Processing failed... , shown: True"}, seen)
+        For Each log In Directory.GetFiles(a.Group, "Forest_CalcDollarVal_*.log")
+            File.Delete(log)
+        Next
     End Sub
 End Class

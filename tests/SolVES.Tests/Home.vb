@@ -5,9 +5,12 @@ Imports ArcMap
 Public Module Home
     Public ReadOnly Property Repo As String = Path.GetDirectoryName(Path.GetDirectoryName(Host.DefaultManifest()))
 
-    ''' <summary>A fresh copy of stubs/home (with its built maxent.jar and executable maxent.bat), run outputs left out.</summary>
+    ''' <summary>
+    ''' A fresh copy of stubs/home (with its built maxent.jar and executable maxent.bat), run outputs left
+    ''' out, in a folder whose name has a space, as home folders often do.
+    ''' </summary>
     Public Function Copy() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "solves-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "solves home-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Dim p As Process = Process.Start(New ProcessStartInfo("cp", "-a """ & Path.Combine(Repo, "stubs", "home") & """ """ & dir & """") With {.UseShellExecute = False})
         p.WaitForExit()
         For Each d As String In {"Results", "Scratch"}
@@ -20,10 +23,11 @@ Public Module Home
         Return Host.Load(Path.Combine(Repo, "src", "Config.esaddinx"))
     End Function
 
-    ''' <summary>Project Setup from its button: types the home folder and project name and clicks OK.</summary>
+    ''' <summary>Project Setup from its button: types the home folder, leaves the box, types the project name and clicks OK.</summary>
     Public Sub Setup(ByVal h As Host, ByVal homeDir As String, ByVal project As String)
         Ui.OnForm(Of SolVES_v3.frmNewProject)(Sub(f)
                                                   Ui.Ctl(Of TextBox)(f, "tb_HomeDir").Text = homeDir
+                                                  f.ValidateChildren()
                                                   Ui.Ctl(Of TextBox)(f, "tb_project_Nm").Text = project
                                                   Ui.Ctl(Of Button)(f, "OK_Button").PerformClick()
                                               End Sub)

@@ -9,7 +9,15 @@ Public Class ProjectSetupTests
                    Dim h = Home.Load()
                    Dim backgrounds As String() = Nothing, boundaries As String() = Nothing, selected As String = Nothing
                    Ui.OnForm(Of frmNewProject)(Sub(f)
-                                                   Ui.Ctl(Of TextBox)(f, "tb_HomeDir").Text = dir
+                                                   ' Typed a key at a time, the folder is checked once the box is left;
+                                                   ' left twice, it lists each dataset once.
+                                                   Dim box = Ui.Ctl(Of TextBox)(f, "tb_HomeDir")
+                                                   For i = 1 To dir.Length
+                                                       box.Text = dir.Substring(0, i)
+                                                   Next
+                                                   f.ValidateChildren()
+                                                   box.Text = dir
+                                                   f.ValidateChildren()
                                                    Dim back = Ui.Ctl(Of ComboBox)(f, "cb_ValMapBack"), bound = Ui.Ctl(Of ComboBox)(f, "cb_locBnd")
                                                    backgrounds = back.Items.Cast(Of String).ToArray()
                                                    boundaries = bound.Items.Cast(Of String).ToArray()
@@ -46,9 +54,13 @@ Public Class ProjectSetupTests
                                                    Dim homeBox = Ui.Ctl(Of TextBox)(f, "tb_HomeDir"), name = Ui.Ctl(Of TextBox)(f, "tb_project_Nm")
                                                    ok.PerformClick()
                                                    homeBox.Text = dir
+                                                   f.ValidateChildren()
                                                    ok.PerformClick()
                                                    homeBox.Text = empty
+                                                   f.ValidateChildren()
                                                    Ui.WaitFor(Function() Ui.Messages.Count = 3)
+                                                   ' The lists no longer offer the datasets of the folder before.
+                                                   seen.Add(Ui.Ctl(Of ComboBox)(f, "cb_ValMapBack").Items.Count & "," & Ui.Ctl(Of ComboBox)(f, "cb_locBnd").Items.Count)
                                                    name.Text = "Forest"
                                                    homeBox.Text = noJar
                                                    ok.PerformClick()
@@ -60,7 +72,7 @@ Public Class ProjectSetupTests
                    Assert.Equal({"Please enter a home directory", "Please enter a project name",
                                  "\Data\SolVES.gdb must exist in the home directory " & empty,
                                  "Error: Maxent\maxent.jar does not exist in Home Directory"}, Ui.Messages.ToArray())
-                   Assert.Equal({"True"}, seen)
+                   Assert.Equal({"0,0", "True"}, seen)
                End Sub)
     End Sub
 End Class

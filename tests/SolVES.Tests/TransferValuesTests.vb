@@ -122,4 +122,21 @@ Public Class TransferValuesTests
                    f.Close()
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub AFailingStepShowsItsErrorAndTheApplicationAgain()
+        Dim dir As String = Nothing
+        Ui.Run(Sub()
+                   Dim h = Transferable(dir)
+                   h.Click(TransferButton)
+                   Dim f = Ui.Open(Of frm_transferValues)()
+                   ' The model takes SLOPE, left unchecked here: Maxent projects nothing.
+                   Ui.Ctl(Of SplitContainer)(f, "sc_envLay").Panel1.Controls.Cast(Of CheckBox).First(Function(c) c.Text = "SLOPE").Checked = False
+                   Ui.Messages.Clear()
+                   Ok(f)
+                   Assert.StartsWith("Error: Processing failed...", Ui.Messages.Single())
+                   Assert.True(h.Application.Visible)
+                   f.Close()
+               End Sub)
+    End Sub
 End Class

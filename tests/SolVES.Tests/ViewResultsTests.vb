@@ -101,6 +101,12 @@ Public Class ViewResultsTests
                        File.Copy(Path.Combine(res, "Cultural_SLOPE_stats_continuous.png"), Path.Combine(res, "Cultural_" & x & "_stats_continuous.png"))
                    Next
                    File.Delete(Path.Combine(dir, "Data", "images", "valueIndex.jpg"))
+                   ' Two more study-area features: one in Wyoming, one beyond every state.
+                   Dim area = Path.Combine(res, "Results.gdb", "Study_Area_Final.csv")
+                   Dim lines = File.ReadAllLines(area).ToList(), tail = lines(1).Substring(lines(1).LastIndexOf(""""c) + 1)
+                   lines.Add("2,""POLYGON ((300000 4700000, 300000 4710000, 310000 4710000, 310000 4700000, 300000 4700000))""" & tail)
+                   lines.Add("3,""POLYGON ((5000000 100000, 5000000 110000, 5010000 110000, 5010000 100000, 5000000 100000))""" & tail)
+                   File.WriteAllLines(area, lines)
                    Ui.Messages.Clear()
                    View(h, "Cultural")
                    Assert.Equal({"Warning:  \Data\images\valueIndex.jpg does not exist. Legend will not be added to map.",
@@ -113,6 +119,9 @@ Public Class ViewResultsTests
                                  "Points/Cultural_TRAINING_POINTS (hidden)", "Points/SURVEY_POINTS_SELECT (hidden)",
                                  "Value Surfaces", "Value Surfaces/Cultural"}, Layers(maps(0)).Take(9).ToArray())
                    Assert.Equal({"Study Area", "STATES"}, Layers(maps(1)))
+                   ' The locator shows Colorado and Wyoming, 50 km around.
+                   Dim box = maps(1).AreaOfInterest
+                   Assert.Equal({150000.0, 4050000.0, 800000.0, 5040000.0}, {box.XMin, box.YMin, box.XMax, box.YMax})
                    Assert.Equal(6, CType(maps(0), IStandaloneTableCollection).StandaloneTableCount)
                    Assert.Equal({"frame Value Map", "surround Alternating Scale Bar", "surround North Arrow", "frame Locator Map",
                                  "graph Cultural_DIST_WATER_stats", "graph Cultural_ELEVATION_stats", "graph Cultural_LANDCOVER_stats",
