@@ -94,9 +94,6 @@ Public Class frmAVL
         For Each CheckBox In Me.pnl_valLay.Controls
             If CheckBox.Checked = True Then
                 count = count + 1
-                ' The bar starts with a maximum of 3, and one step is added per checked layer; two
-                ' layers give a maximum of 5.
-                ProgressBar1.Maximum = ProgressBar1.Maximum + 1
             End If
         Next
 
@@ -111,6 +108,9 @@ Public Class frmAVL
         item = 0
 
         If ok = True Then
+            ' The bar starts with a maximum of 3, and one step is added per checked layer; two
+            ' layers give a maximum of 5.
+            ProgressBar1.Maximum = ProgressBar1.Maximum + count
             started = True
             mes = Nothing
             ' The host application is hidden while processing runs and shown again at the end of a

@@ -361,9 +361,11 @@ Public Class frmAnalyzeData
                 passed = False
             End If
 
-            'Modify the progress bar to account for the number of layers
-            ProgressBar1.Maximum += (2 * numSP)
-            ProgressBar1.Width += (15 * numSP)
+            'Modify the progress bar to account for the number of layers, once the run can start
+            If passed Then
+                ProgressBar1.Maximum += (2 * numSP)
+                ProgressBar1.Width += (15 * numSP)
+            End If
 
         Catch ex As Exception
             MsgBox("Error processing: " & ex.Message)
