@@ -41,6 +41,8 @@ Public Class frmAVL
         Dim CheckBox As CheckBox
         Dim boxfont As Font = New Font("Microsoft Sans Serif", 10, FontStyle.Bold)
 
+        ' The panel holds only the layers listed for this choice.
+        pnl_valLay.Controls.Clear()
         propertySet = New PropertySet
         propertySet.SetProperty("DATABASE", database)
         pWorkspaceFactory = New FileGDBWorkspaceFactory
