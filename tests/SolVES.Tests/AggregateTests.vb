@@ -11,7 +11,7 @@ Public Class AggregateTests
         a = fixture
     End Sub
 
-    ''' <summary>Opens the form from its button on a new host, picks the subgroup and checks the layers.</summary>
+    ''' <summary>Opens the form from its button on the host, picks the subgroup and checks the layers.</summary>
     Private Function Open(ByVal h As ArcMap.Host, ByVal ParamArray layers As String()) As frmAVL
         h.Click("VELVATEC_SolVES_v3_AggValueLayers")
         Dim f = Ui.Open(Of frmAVL)()
