@@ -368,9 +368,6 @@ Public Class formatMap
             Dim pDatasetsRes As IEnumDataset = pDatasetRes.Subsets
             Dim pSubDatasetRes As IDataset = pDatasetsRes.Next
             Dim iloc As Integer
-            Dim j As Integer
-            iloc = 0
-            j = 0
             Do Until pSubDatasetRes Is Nothing
                 If pSubDatasetRes.Category = "Fgdb Raster Dataset" Then
                     Dim pRLayer As IRasterLayer = New RasterLayer
@@ -633,8 +630,6 @@ Public Class formatMap
             pDatasetRes = pFeatureWSpaceRes
             Dim pDatasetsRes As IEnumDataset = pDatasetRes.Subsets
             Dim pSubDatasetRes As IDataset = pDatasetsRes.Next
-            Dim j As Integer
-            j = 0
             Do Until pSubDatasetRes Is Nothing
                 If pSubDatasetRes.Category = "Fgdb Raster Dataset" Then
                     If pSubDatasetRes.Name = rasLay Then
@@ -707,8 +702,8 @@ Public Class formatMap
         'Add name to page
         pFormattedTS.Font = pFont
         pFormattedTS.Color = pColor
-        pFormattedTS.HorizontalAlignment = 1
-        ' HorizontalAlignment 1 centres each title on x = 10, half of the 20-unit page width.
+        pFormattedTS.HorizontalAlignment = esriTextHorizontalAlignment.esriTHACenter
+        ' Centred alignment puts each title on x = 10, half of the 20-unit page width.
         ' Lines sit at y 14.5, 14 and 13.5.
         pPoint.X = 10
         pPoint.Y = 14.5
@@ -730,7 +725,7 @@ Public Class formatMap
         pFont.Bold = True
         pFormattedTS.Font = pFont
         pFormattedTS.Color = pColor
-        pFormattedTS.HorizontalAlignment = 1
+        pFormattedTS.HorizontalAlignment = esriTextHorizontalAlignment.esriTHACenter
         pPoint.X = 10
         pPoint.Y = 14
 
@@ -748,7 +743,7 @@ Public Class formatMap
         'Add value surface name
         pFormattedTS.Font = pFont
         pFormattedTS.Color = pColor
-        pFormattedTS.HorizontalAlignment = 1
+        pFormattedTS.HorizontalAlignment = esriTextHorizontalAlignment.esriTHACenter
         pPoint.X = 10
         pPoint.Y = 13.5
 
@@ -791,7 +786,6 @@ Public Class formatMap
         Dim pActiveView As IActiveView
         Dim pGraphicsContainer As IGraphicsContainer
         Dim pPagel As IPageLayout
-        Dim gpGeoprocessor As Geoprocessor
         Dim pDataGraphT As IDataGraphT
         Dim pAxisProp As IDataGraphTAxisProperties
         Dim pMap As IMap
@@ -802,10 +796,6 @@ Public Class formatMap
             pActiveView = pPagel
             pGraphicsContainer = pPagel
             pMap = pDoc.FocusMap
-
-            gpGeoprocessor = New Geoprocessor
-            gpGeoprocessor.AddOutputsToMap = False
-            pDataGraphT = New DataGraphT
 
             pDataGraphT = New DataGraphT
             pActiveView.FocusMap = pSVMap
@@ -848,14 +838,14 @@ Public Class formatMap
             pSeries.SetField(1, strLabel)
             pSeries.InLegend = False
             pSeries.Marks = False
-            pSeries.ColorType = CType(4, esriGraphColorType)
+            pSeries.ColorType = esriGraphColorType.esriGraphColorCustomAll
             pSeries.CustomColor = 0
 
             If strGraphType = "continuous" Then
                 Dim pLineSeriesProps As ILineSeriesProperties = CType(pSeries, ILineSeriesProperties)
                 Dim pDataGraphTSymbolProps As IDataGraphTSymbolProperties
                 pDataGraphTSymbolProps = pLineSeriesProps.SymbolProperties
-                pDataGraphTSymbolProps.Style = CType(9, esriDataGraphTSymbolType)
+                pDataGraphTSymbolProps.Style = esriDataGraphTSymbolType.esriDataGraphTSymbolNothing
 
                 Dim pSortSeriesProps As IDataSortSeriesProperties = CType(pSeries, IDataSortSeriesProperties)
                 Dim num As Long
@@ -934,7 +924,7 @@ Public Class formatMap
             ' 11 rows.
             Dim pRColor(11) As IColor
             pRColor(0) = New RgbColor
-            pRColor(0).Transparency = CByte(0)
+            pRColor(0).Transparency = 0
             pRColor(1) = New RgbColor
             pRColor(1).RGB = RGB(8, 8, 255)
             pRColor(2) = New RgbColor
@@ -974,17 +964,16 @@ Public Class formatMap
             For i = 2 To pNumRows
                 row = pTable.GetRow(i)
                 value = row.Value(vIndex)
-                pUVRen.AddValue(0, CInt(i - 1), value)
-                pUVRen.Label(0, CInt(i - 1)) = CStr(i - 1)
-                If i = 2 Then pUVRen.Label(0, CInt(i - 1)) = pUVRen.Label(0, CInt(i - 1)) + " - Low"
-                If i = pNumRows Then pUVRen.Label(0, CInt(i - 1)) = pUVRen.Label(0, CInt(i - 1)) + " - High"
+                pUVRen.AddValue(0, i - 1, value)
+                pUVRen.Label(0, i - 1) = CStr(i - 1)
+                If i = 2 Then pUVRen.Label(0, i - 1) = pUVRen.Label(0, i - 1) + " - Low"
+                If i = pNumRows Then pUVRen.Label(0, i - 1) = pUVRen.Label(0, i - 1) + " - High"
                 pFillSym = New SimpleFillSymbol
                 pFillSym.Color = pRColor(i - 1)
-                pUVRen.Symbol(0, CInt(i - 1)) = pFillSym
+                pUVRen.Symbol(0, i - 1) = pFillSym
             Next i
             pRasterRen.Update()
             pRLayer.Renderer = pUVRen
-            pRLayer = Nothing
             pUVRen = Nothing
             pRasterRen = Nothing
             pFillSym = Nothing
@@ -1300,7 +1289,6 @@ Public Class formatMap
         ' each graph image in the results folder is matched to its table in the results geodatabase
 
         Dim graphPath() As String = System.IO.Directory.GetFiles(HomeDir & "\Results\" & ProjName & "\" & name, "*.png")
-        Dim imageName As String = Nothing
         Dim graphName As String = Nothing
         Dim resGDB As String = HomeDir & resultsGDB
         Dim pNames As IPropertySet = New PropertySet
@@ -1311,17 +1299,14 @@ Public Class formatMap
         pDataset = pFeatureWSpace
         Dim pDatasets As IEnumDataset = pDataset.Subsets
         Dim pSubDataset As IDataset = pDatasets.Next
-        Dim iloc As Integer
-        iloc = 0
-        Dim pDataGraph As IDataGraphT = Nothing
         Dim tn As String = Nothing
         Dim dbName As String = Nothing
         Dim valField As String = Nothing
         Dim imgName As String = Nothing
-        Dim xpos As Double = 8.9
-        Dim ypos As Double = 14.2
-        Dim xposmatch As Double = 9.82
-        Dim yposmatch As Double = 13.02
+        Dim graphXMin As Double = 8.9
+        Dim graphXMax As Double = 14.2
+        Dim graphYMin As Double = 9.82
+        Dim graphYMax As Double = 13.02
         Dim gxmin As Double
         Dim gymin As Double
         Dim gxmax As Double
@@ -1329,7 +1314,6 @@ Public Class formatMap
         Dim imext As Integer = 0
         Const maxGraph As Integer = 6
         Dim tableCountPerName As Integer = 0
-        Dim str As String = Nothing
 
         Try
             Do Until pSubDataset Is Nothing
@@ -1343,14 +1327,13 @@ Public Class formatMap
                             ' "slope_ValA_continuous.png", tn is "slope_ValA" and valField is
                             ' "continuous".
                             imgName = Path.GetFileName(strFileName)
-                            tn = imgName.Substring(0, imgName.Length - (imgName.Length - imgName.LastIndexOf("_")))
+                            tn = imgName.Substring(0, imgName.LastIndexOf("_"))
                             valField = strFileName.Substring(strFileName.LastIndexOf("_") + 1, strFileName.Length - strFileName.LastIndexOf("_") - 5)
                             ' A results table is graphed when its name contains tn, so one
                             ' table can match several image files and be counted once per
                             ' match.
                             If pSubDataset.Name.IndexOf(tn) <> -1 Then
                                 tableCountPerName = tableCountPerName + 1
-                                pDataGraph = New DataGraphT
                                 Dim pNames2 As IPropertySet = New PropertySet
                                 pNames2.SetProperty("DATABASE", HomeDir & resultsGDB)
                                 Dim pWorkspaceFact2 As IWorkspaceFactory = New FileGDBWorkspaceFactory
@@ -1362,15 +1345,15 @@ Public Class formatMap
 
                                 'need to position each graph on the page layout
                                 If (tableCountPerName - 1) Mod 2 = 0 Then
-                                    gymin = xposmatch - 3.3 * imext
-                                    gymax = yposmatch - 3.3 * imext
-                                    gxmin = xpos
-                                    gxmax = ypos
+                                    gymin = graphYMin - 3.3 * imext
+                                    gymax = graphYMax - 3.3 * imext
+                                    gxmin = graphXMin
+                                    gxmax = graphXMax
                                 Else
-                                    gxmin = xpos + 5.5
-                                    gxmax = ypos + 5.5
-                                    gymin = xposmatch - 3.3 * imext
-                                    gymax = yposmatch - 3.3 * imext
+                                    gxmin = graphXMin + 5.5
+                                    gxmax = graphXMax + 5.5
+                                    gymin = graphYMin - 3.3 * imext
+                                    gymax = graphYMax - 3.3 * imext
                                     imext = imext + 1
                                 End If
 
@@ -1409,7 +1392,6 @@ Public Class formatMap
         Dim pElement As IElement
         Dim pGraphicsContainer As IGraphicsContainer
         Dim pPageL As IPageLayout
-        Dim pTextElement As ITextElement
         Dim pFormattedTS As IFormattedTextSymbol
         Dim pTxtColor As IColor
         Dim pPoint As IPoint
@@ -1430,8 +1412,7 @@ Public Class formatMap
         pFormattedTS = New TextSymbol
         pFormattedTS.Font = pStdFont
         pFormattedTS.Color = pTxtColor
-        Const align As Integer = 0 ' left align end of the first line at xpos
-        pFormattedTS.HorizontalAlignment = align
+        pFormattedTS.HorizontalAlignment = esriTextHorizontalAlignment.esriTHALeft ' left align end of the first line at xPos
 
         'This code gets the model fit measures because the model no longer writes this info to the model comparison mdb file
         Dim fs As FileStream
@@ -1503,7 +1484,6 @@ Public Class formatMap
         Dim pElement As IElement
         Dim pGraphicsContainer As IGraphicsContainer
         Dim pPageL As IPageLayout
-        Dim pTextElement As ITextElement
         Dim pFormattedTS As IFormattedTextSymbol
         Dim pTxtColor As IColor
         Dim pPoint As IPoint
@@ -1528,8 +1508,7 @@ Public Class formatMap
         pFormattedTS = New TextSymbol
         pFormattedTS.Font = pStdFont
         pFormattedTS.Color = pTxtColor
-        Const align As Integer = 0 ' left align end of the first line at xpos
-        pFormattedTS.HorizontalAlignment = align
+        pFormattedTS.HorizontalAlignment = esriTextHorizontalAlignment.esriTHALeft ' left align end of the first line at xPos
 
         pPoint.Y = yPos
         pPoint.X = xPos
