@@ -6,8 +6,6 @@ Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.esriSystem
 Imports System.IO
-Imports System.IO.StreamWriter
-Imports System.IO.FileStream
 Imports System.Data.OleDb
 
 Public Class frm_transferValues
@@ -125,9 +123,8 @@ Public Class frm_transferValues
         cb_model.Items.Clear()
         For Each file In files
             fileLi = Path.GetFileName(file)
-            ' The length expression reduces to LastIndexOf("."), so only the final extension is
-            ' removed. For example, "m1.v2.lambdas" gives "m1.v2".
-            fileLi = fileLi.Substring(0, fileLi.Length - (fileLi.Length - fileLi.LastIndexOf(".")))
+            ' Only the final extension is removed. For example, "m1.v2.lambdas" gives "m1.v2".
+            fileLi = fileLi.Substring(0, fileLi.LastIndexOf("."))
             cb_model.Items.Add(fileLi)
         Next
         cb_model.Enabled = True
@@ -170,7 +167,7 @@ Public Class frm_transferValues
 
         'check env layers and snap raster
         Dim lCnt As Integer = 0
-        Dim atLeat1 As Boolean = False
+        Dim atLeast1 As Boolean = False
         Dim layerName As String = ""
         Dim snapLayer As ESRI.ArcGIS.Carto.IRasterLayer = Nothing
         Dim chkCbx As CheckBox
@@ -183,7 +180,7 @@ Public Class frm_transferValues
 
         For Each chkCbx In sc_envLay.Panel1.Controls
             If chkCbx.Checked = True Then
-                atLeat1 = True
+                atLeast1 = True
                 layerName = chkCbx.Text
                 snapLayer = sup.openRasLayer(layerName, envPath)
                 llPt(lCnt) = snapLayer.AreaOfInterest.LowerLeft
@@ -204,7 +201,7 @@ Public Class frm_transferValues
                 lCnt += 1
             End If
         Next
-        If atLeat1 = False Then
+        If atLeast1 = False Then
             MsgBox("At least one Environmental Layer is required.", MsgBoxStyle.OkOnly)
             flagCont = False
         End If
@@ -300,15 +297,15 @@ Public Class frm_transferValues
                 'filter just those layers used in model
                 For Each cmb As ComboBox In sc_envLay.Panel2.Controls
                     If layCheck(di) = True Then
-                        Dim cat As String
+                        Dim bilNearNeigh As String
                         strType(bi) = cmb.Name & ":" & cmb.Text
                         ' Categorical layers use nearest-neighbour resampling so class codes are
                         ' kept; bilinear resampling would blend them into values that are not real
                         ' classes.
                         If cmb.Text = "Categorical" Then
-                            cat = "NEAREST"
+                            bilNearNeigh = "NEAREST"
                         Else
-                            cat = "BILINEAR"
+                            bilNearNeigh = "BILINEAR"
                         End If
 
                         'extract by mask
@@ -321,7 +318,7 @@ Public Class frm_transferValues
                         End If
 
                         'resample
-                        mess3 = sup.resampleDS(scratchGDB & "\" & cmb.Name & "_extract", scratchGDB & "\" & cmb.Name, outCellSize, cat, HomeDir & resultsGDB & "\Study_Area_Final")
+                        mess3 = sup.resampleDS(scratchGDB & "\" & cmb.Name & "_extract", scratchGDB & "\" & cmb.Name, outCellSize, bilNearNeigh, HomeDir & resultsGDB & "\Study_Area_Final")
                         tb_mess3.AppendText(mess3 & vbNewLine & vbNewLine)
                         If mess3.IndexOf("Failed") > 0 Then
                             Throw New Exception("Processing failed... " & vbCrLf & " See log file in " & HomeDir & "\Logs\ for more information")
@@ -359,16 +356,14 @@ Public Class frm_transferValues
 
             'define file paths
             Dim samplepath As String = Chr(34) & HomeDir & maxentData & "\Samples" & Chr(34)
-            ' VB names ignore case, so this overwrites envPath. The geodatabase path used for the
-            ' extent check is replaced with the quoted ASCII folder passed to Maxent.
-            envpath = Chr(34) & HomeDir & maxentData & "\Environmental" & Chr(34)
+            ' The geodatabase path used for the extent check is replaced with the quoted ASCII
+            ' folder passed to Maxent.
+            envPath = Chr(34) & HomeDir & maxentData & "\Environmental" & Chr(34)
             Dim outputpath As String = Chr(34) & HomeDir & maxentData & "\Output\" & modelValue & ".asc" & Chr(34)
             Dim modelpath As String = Chr(34) & HomeDir & "\Models\" & srcProjName & "\" & subGrp & "\" & modelValue & ".lambdas" & Chr(34)
 
             Dim proc As System.Diagnostics.Process = Nothing
             Dim sInfo As ProcessStartInfo = Nothing
-            Dim loadModelBat As System.IO.FileStream = Nothing
-            Dim loadModelBatWriter As System.IO.StreamWriter = Nothing
 
             'run maxent.bat
             Try
@@ -376,7 +371,7 @@ Public Class frm_transferValues
                 pTxtStream = New System.IO.StreamWriter(TxtFS)
                 ' Maxent projects the chosen lambdas model onto the ASCII grids in Environmental
                 ' and writes one output grid. Paths are quoted because HomeDir may contain spaces.
-                pTxtStream.WriteLine("java -mx900m -cp " & Chr(34) & HomeDir & "\Maxent\maxent.jar" & Chr(34) & " density.Project " & modelpath & " " & envpath & " " & outputpath & " autorun")
+                pTxtStream.WriteLine("java -mx900m -cp " & Chr(34) & HomeDir & "\Maxent\maxent.jar" & Chr(34) & " density.Project " & modelpath & " " & envPath & " " & outputpath & " autorun")
                 ' A nonzero Java exit keeps the console open, and WaitForExit then waits until the
                 ' user dismisses it.
                 pTxtStream.WriteLine("@if errorlevel 1 pause")
@@ -384,10 +379,8 @@ Public Class frm_transferValues
                 tb_mess3.AppendText("Starting Maxent..." & vbNewLine & vbNewLine)
 
                 sInfo = New ProcessStartInfo(HomeDir & "\Maxent\maxent.bat")
-                sInfo.UseShellExecute = False
-                sInfo.CreateNoWindow = True
-                ' Only this second pair of settings takes effect. The batch runs through the shell
-                ' in a visible window, so a paused error prompt can be seen.
+                ' The batch runs through the shell in a visible window, so a paused error prompt can
+                ' be seen.
                 sInfo.UseShellExecute = True
                 sInfo.CreateNoWindow = False
                 proc = System.Diagnostics.Process.Start(sInfo)
