@@ -15,7 +15,6 @@ Public Class frmNewProject
 
     Private m_pApplication As IApplication
     Private pDoc As IMxDocument
-    Private gdbAvail As Object = True
     Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
@@ -76,7 +75,6 @@ Public Class frmNewProject
 
     ''' <summary>
     ''' Sets the tooltips here rather than in the constructor, so call this before showing the form.
-    ''' The 1 converts to True.
     ''' </summary>
     Public Function Init(ByVal pApplication As IApplication) As Boolean
 
@@ -92,7 +90,7 @@ Public Class frmNewProject
         ToolTip1.SetToolTip(cb_ValMapBack, "Navigate to the value map background image.")
         ToolTip1.SetToolTip(cb_locBnd, "Navigate to the polygon to be used for the locator map.")
 
-        Return 1
+        Return True
     End Function
 
     ''' <summary>
@@ -134,7 +132,7 @@ Public Class frmNewProject
             End If
 
 
-        Catch ex As system.exception
+        Catch ex As System.Exception
 
         End Try
 
@@ -146,16 +144,12 @@ Public Class frmNewProject
     ''' </summary>
     Private Sub tb_HomeDir_Validated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tb_HomeDir.Validated
 
-        Dim pWrksapce As IWorkspace
-        Dim pWrksapceFact As IWorkspaceFactory
+        Dim pWorkspaceFact As IWorkspaceFactory
         Dim pPropSet As IPropertySet
-        Dim pFeatWrksapce As IFeatureWorkspace
+        Dim pFeatWorkspace As IFeatureWorkspace
         Dim pEnumDataset As IEnumDataset
-        Dim pEnumNames As IEnumDatasetName
         Dim aDataset As IDataset
-        Dim aDatasetName As IDatasetName
         Dim pFeatCls As IFeatureClass
-        Dim indx As Integer = 0
 
         'This is the workspace name and path
         Dim sFileName As String = tb_HomeDir.Text & "\Data\SolVES.gdb"
@@ -185,14 +179,14 @@ Public Class frmNewProject
             pPropSet.SetProperty("DATABASE", sFileName)
 
             'set the workspaceFactory and Workspace object
-            pWrksapceFact = New FileGDBWorkspaceFactory
+            pWorkspaceFact = New FileGDBWorkspaceFactory
             ' Open throws if the geodatabase cannot be opened, and the catch below reports it.
-            pFeatWrksapce = pWrksapceFact.Open(pPropSet, 0)
+            pFeatWorkspace = pWorkspaceFact.Open(pPropSet, 0)
 
             'We have a workspace and a workspace factory, now get the datasets in the GDB
 
             'Get all of the datasets
-            pEnumDataset = CType(pFeatWrksapce, IDataset).Subsets
+            pEnumDataset = CType(pFeatWorkspace, IDataset).Subsets
             aDataset = pEnumDataset.Next
 
 
