@@ -45,9 +45,8 @@ Public Class frmCDVL
 
 
     Private Sub bt_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bt_OK.Click
-        Dim sup As New Support
+        Dim sup As New support
         Dim PassValidate As Boolean
-        Dim pFormatMap As New formatMap
         PassValidate = True
 
 
@@ -80,12 +79,12 @@ Public Class frmCDVL
             dvLayerName = cb_valLayName.Text
             ' Runs only after IsNumeric has accepted the text, so CDbl gets a number.
             dolAmnt = CDbl(tb_totDolAmnt.Text)
-            Dim pRow As ICursor
+            Dim pCursor As ICursor
             Dim pRaster As IRaster
             Dim pRasterBand As IRasterBand
             Dim pRasterBandCol As IRasterBandCollection
             Dim lRLayer As IRasterLayer
-            Dim pD_vRow As IRow
+            Dim pRow As IRow
             'go to the attributes table and get the pixel count field and then calculate the pixel count
 
 
@@ -110,19 +109,19 @@ Public Class frmCDVL
                 End If
 
                 pTable = pRasterBand.AttributeTable
-                pRow = pTable.Search(Nothing, True)
-                pD_vRow = pRow.NextRow
+                pCursor = pTable.Search(Nothing, True)
+                pRow = pCursor.NextRow
 
                 ' The bar's maximum is 5, and a full run adds four steps.
-                ProgressBar1.Value() = ProgressBar1.Value() + 1
+                ProgressBar1.Value = ProgressBar1.Value + 1
 
-                Do Until pD_vRow Is Nothing
+                Do Until pRow Is Nothing
                     ' Adds the third attribute field (pixel count) of every row, so this is the
                     ' raster's total pixel count. It stays 0 when the table has no rows.
-                    lPixel_count = lPixel_count + pD_vRow.Value(2)
-                    pD_vRow = pRow.NextRow
+                    lPixel_count = lPixel_count + pRow.Value(2)
+                    pRow = pCursor.NextRow
                 Loop
-                ProgressBar1.Value() = ProgressBar1.Value() + 1
+                ProgressBar1.Value = ProgressBar1.Value + 1
             Catch ex As System.ObjectDisposedException
                 MsgBox("Cancelled")
                 Exit Sub
@@ -149,7 +148,7 @@ Public Class frmCDVL
                     Throw New Exception("Processing failed... " & vbCrLf & " See log file in " & HomeDir & "\Logs\ for more information")
                 End If
 
-                ProgressBar1.Value() = ProgressBar1.Value() + 1
+                ProgressBar1.Value = ProgressBar1.Value + 1
 
                 ' CInt throws OverflowException above Int32.MaxValue (2,147,483,647 pixels). The
                 ' general handler below catches it as a processing error.
@@ -160,7 +159,7 @@ Public Class frmCDVL
                     Throw New Exception("Processing failed... " & vbCrLf & " See log file in " & HomeDir & "\Logs\ for more information")
                 End If
 
-                ProgressBar1.Value() = ProgressBar1.Value() + 1
+                ProgressBar1.Value = ProgressBar1.Value + 1
 
             Catch ex As System.ObjectDisposedException
                 MsgBox("Cancelled")
