@@ -18,7 +18,7 @@ Public Class frmAVL
     Private Sub AVLForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
 
-        Dim yInfo As DirectoryInfo = Nothing
+        Dim resultsAllSVTs As DirectoryInfo = Nothing
 
         If ProjName Is Nothing Then
             MsgBox("A project has not been set up.  Please set up a project and run Transfer Values.")
@@ -26,8 +26,8 @@ Public Class frmAVL
         Else
             ' Each subfolder of the project's results folder is one choice, and its name also
             ' becomes part of the log path.
-            yInfo = New DirectoryInfo(GlobalMod.HomeDir & "\Results\" & ProjName)
-            For Each di As DirectoryInfo In yInfo.GetDirectories
+            resultsAllSVTs = New DirectoryInfo(GlobalMod.HomeDir & "\Results\" & ProjName)
+            For Each di As DirectoryInfo In resultsAllSVTs.GetDirectories
                 cb_svtSS.Items.Add(di.Name)
             Next
         End If
