@@ -1343,12 +1343,11 @@ Public Class frmAnalyzeData
     Private Sub calcStats()
 
         Dim lNames As String() = {"NAME", "N_COUNT", "R_RATIO", "Z_SCORE"}
-        ' The brackets escape the VB keywords CType and CBool so they can serve as local names.
-        ' lNames, [cType], len and [cBool] are parallel: entry i of each describes the same AVG_NN
-        ' field, e.g. NAME is TEXT of length 255 and the other three take length 0.
-        Dim [cType] As String() = {"TEXT", "LONG", "DOUBLE", "DOUBLE"}
+        ' lNames, fldTypes, len and fldNullable are parallel: entry i of each describes the same
+        ' AVG_NN field, e.g. NAME is TEXT of length 255 and the other three take length 0.
+        Dim fldTypes As String() = {"TEXT", "LONG", "DOUBLE", "DOUBLE"}
         Dim len() As Integer = {255, 0, 0, 0}
-        Dim [cBool]() As Boolean = {True, True, True, True}
+        Dim fldNullable() As Boolean = {True, True, True, True}
 
         Dim support As New support
         mess = "Calculating statistics ... "
@@ -1372,7 +1371,7 @@ Public Class frmAnalyzeData
 
         End If
         ''Calculate the average nearest neighbor for the entire study area and for each zone
-        support.crtTbl(resultsGDB, "AVG_NN", lNames, [cType], len, [cBool])
+        support.crtTbl(resultsGDB, "AVG_NN", lNames, fldTypes, len, fldNullable)
 
         Try
 
