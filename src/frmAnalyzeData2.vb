@@ -32,7 +32,6 @@ Public Class frmAnalyzeData2
     Dim outTestFS As FileStream
     Dim pLogStream As StreamWriter
     Dim LogFS As FileStream
-    Dim theName As String
     Dim mess2 As String = ""
     ''' <summary>
     ''' Set by OK before any work starts. Cancel then closes and disposes the form instead of
@@ -52,7 +51,6 @@ Public Class frmAnalyzeData2
         Dim cnt As Label = Nothing
         Dim score As Label = Nothing
         Dim ratio As Label = Nothing
-        Dim cntLbl As String
 
         tblLayPnl.BorderStyle = BorderStyle.Fixed3D
         tblLayPnl.AutoScrollPosition = New System.Drawing.Point(841, 109)
@@ -126,7 +124,7 @@ Public Class frmAnalyzeData2
         '------------------Create and load bat file to run maxent----------------------------------
         'Setup step count for number of grids
         Dim thing As Object
-        Dim prob As CheckBox
+        Dim cbox As CheckBox
         Dim numberOfGrids As Integer
         Dim tempRS As String = ""
         started = True
@@ -139,8 +137,8 @@ Public Class frmAnalyzeData2
             ' are counted as grids.
             For Each thing In Me.tblLayPnl.Controls
                 If TypeOf thing Is CheckBox Then
-                    prob = CType(thing, CheckBox)
-                    If prob.Checked Then
+                    cbox = CType(thing, CheckBox)
+                    If cbox.Checked Then
                         checked = True
                         numberOfGrids += 1
                     End If
@@ -181,10 +179,10 @@ Public Class frmAnalyzeData2
             Try
                 For Each thing In Me.tblLayPnl.Controls
                     If TypeOf thing Is CheckBox Then
-                        prob = CType(thing, CheckBox)
+                        cbox = CType(thing, CheckBox)
                         'replace blank spaces with underscore to make filenames work in maxent
-                        If prob.Checked = False Then
-                            Dim tmp As String = prob.Text
+                        If cbox.Checked = False Then
+                            Dim tmp As String = cbox.Text
                             tmp = tmp.Replace(" ", "_")
                             ' Spaces become underscores because the name is one command-line token
                             ' for Maxent. The same replacement is used later to find
@@ -192,7 +190,7 @@ Public Class frmAnalyzeData2
                             ' unchecked name adds its own togglespeciesselected argument.
                             tempRS = tempRS & "togglespeciesselected=" + tmp + " "
                         Else
-                            Dim tmp As String = prob.Text
+                            Dim tmp As String = cbox.Text
                             Dim gridName As String = tmp.Replace(" ", "_")
 
                             ' Builds the value index grid for each checked name from
@@ -292,11 +290,9 @@ Public Class frmAnalyzeData2
             Dim pFiles() As String
             Dim tar As String = "*.asc"  'use this to look through only asc files
             Dim pFIO As String   'And this to capture the whole file path, which is what get file gets
-            Dim specNam As String = theName  'make a copy for nameing the new file layer
             ' Every .asc file in Output is converted, not only those for the checked names.
             pFiles = Directory.GetFiles(outPath, tar)
             Dim tmpName As String = Nothing
-            Dim cnt As Integer = 0
             'get the file name and evoke routine to convert to grid
             Try
                 For Each pFIO In pFiles
@@ -323,7 +319,6 @@ Public Class frmAnalyzeData2
                     If (mess2.IndexOf("Failed")) > 0 Then
                         Throw New System.Exception("Processing failed... " + CrLf + " See log file in " + HomeDir + "\Logs\ for more information")
                     End If
-                    cnt = cnt + 1
                 Next
                 ProgressBar1.Value += 1
             Catch anExc As ObjectDisposedException
@@ -341,9 +336,8 @@ Public Class frmAnalyzeData2
 
 
             '------------------Run zonal stats for all models and create results AND calc VI ---------------------------------
-            Dim gdbPath As String = HomeDir + solvesGDB
             Dim scratchPath As String = HomeDir + scratchGDB
-            Dim metContx As String
+            Dim rasName As String
             Try
 
                 ' Set the workspace (to access the scratch geodatabase) 
@@ -360,19 +354,19 @@ Public Class frmAnalyzeData2
                     ' Only file geodatabase rasters are considered. Tables and feature classes in
                     ' the scratch geodatabase are skipped.
                     If pGRIDDataset.Category = "Fgdb Raster Dataset" Then
-                        metContx = pGRIDDataset.Name
+                        rasName = pGRIDDataset.Name
                         ' The length test keeps Substring from failing on names of four characters
                         ' or fewer.
-                        If metContx.Length > 4 Then
-                            If metContx.Substring(metContx.Length - 4) = "_100" Then
+                        If rasName.Length > 4 Then
+                            If rasName.Substring(rasName.Length - 4) = "_100" Then
                                 ' layCheck and layName are parallel arrays. Each checked index k
                                 ' yields one stats table per _100 raster.
                                 For k As Integer = 0 To layCheck.Length - 1
                                     If layCheck(k) = True Then
                                         ' Example: "Scenic_100" gives "Scenic", and the table is
                                         ' resultsGDB\Scenic_<layName(k)>_stats.
-                                        Dim federalStateName As String = metContx.Substring(0, metContx.Length - 4)
-                                        mess2 = support.zonStatTbl(scratchGDB + "\" + metContx, "VALUE", solvesGDB + "\" + layName(k), resultsGDB + "\" + federalStateName + "_" + layName(k) + "_stats", HomeDir + resultsGDB + "\Study_Area_Final")
+                                        Dim valName As String = rasName.Substring(0, rasName.Length - 4)
+                                        mess2 = support.zonStatTbl(scratchGDB + "\" + rasName, "VALUE", solvesGDB + "\" + layName(k), resultsGDB + "\" + valName + "_" + layName(k) + "_stats", HomeDir + resultsGDB + "\Study_Area_Final")
                                         tb_mess2.AppendText(mess2 + CrLf + CrLf)
 
                                         If (mess2.IndexOf("Failed")) > 0 Then
@@ -381,14 +375,14 @@ Public Class frmAnalyzeData2
                                         ProgressBar1.Value += 1
                                         ' VI is added as FLOAT so the division below keeps its
                                         ' fraction.
-                                        mess2 = support.addFld(resultsGDB + "\" + federalStateName + "_" + layName(k) + "_stats", "VI", "FLOAT", 0, True)
+                                        mess2 = support.addFld(resultsGDB + "\" + valName + "_" + layName(k) + "_stats", "VI", "FLOAT", 0, True)
                                         tb_mess2.AppendText(mess2 + CrLf + CrLf)
                                         If (mess2.IndexOf("Failed")) > 0 Then
                                             Throw New System.Exception("Processing failed... " + CrLf + " See log file in " + HomeDir + "\Logs\ for more information")
                                         End If
                                         ' Rescales the 100-point zone value to the 10-point scale.
                                         ' Example: VALUE 75 gives VI 7.5.
-                                        mess2 = support.calcFld(resultsGDB + "\" + federalStateName + "_" + layName(k) + "_stats", "VI", "[VALUE] / 10")
+                                        mess2 = support.calcFld(resultsGDB + "\" + valName + "_" + layName(k) + "_stats", "VI", "[VALUE] / 10")
                                         tb_mess2.AppendText(mess2 + CrLf + CrLf)
                                         If (mess2.IndexOf("Failed")) > 0 Then
                                             Throw New System.Exception("Processing failed... " + CrLf + " See log file in " + HomeDir + "\Logs\ for more information")
@@ -478,16 +472,14 @@ Public Class frmAnalyzeData2
                 pCVSStream.Close()
                 pOutStream = Nothing 'these objects must be set to nothing right after
                 pCVSStream = Nothing '  the .close or lines are repeated in some cases
-                Dim lineCount As Integer = 0
                 Dim newNam As String
                 Dim samSplit() As String
                 'Itemize list of items in tblLayPnl and get out check box and get the box
                 For Each thing In Me.tblLayPnl.Controls
                     If TypeOf thing Is CheckBox Then
-                        prob = CType(thing, CheckBox)
-                        If prob.Checked = True Then
-                            lineCount += 1
-                            newNam = prob.Text
+                        cbox = CType(thing, CheckBox)
+                        If cbox.Checked = True Then
+                            newNam = cbox.Text
                             newNam = newNam.Replace(" ", "_")
                             'Open the csv file and look for species name - Form2 returns the species name only
                             'The sample predictions are split into sample_predictions_train.csv and sample_predictions_test.csv
